@@ -1,0 +1,56 @@
+Partial Class AppSettingsTree
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents scSettings As SplitContainer
+    Friend WithEvents tvSettings As TreeView
+    Friend WithEvents btnExit As Button
+    Friend WithEvents btnSave As Button
+    Friend WithEvents lblStatus As Label
+    Friend WithEvents panEntity As Panel
+    Friend WithEvents panSharedFolder As Panel
+    Friend WithEvents btnBrowseSharedFolder As Button
+    Friend WithEvents txtSharedFolder As TextBox
+    Friend WithEvents lblSharedFolder As Label
+    Friend WithEvents btnEntityDelete As Button
+    Friend WithEvents btnEntityAddUpdate As Button
+    Friend WithEvents cmbEntityQBFile As ComboBox
+    Friend WithEvents txtEntityName As TextBox
+    Friend WithEvents lblEntityQBFile As Label
+    Friend WithEvents lblEntityName As Label
+    Friend WithEvents btnEntityClear As Button
+    Friend WithEvents lblEntityID As Label
+    Friend WithEvents cmbDepositToAcct As ComboBox
+    Friend WithEvents lblDepositToAcct As Label
+    Friend WithEvents txtLogRetention As TextBox
+    Friend WithEvents lblLogRetention As Label
+    Friend WithEvents lblQBFileStatus As Label
+    Friend WithEvents dtBillLastProcessed As DateTimePicker
+    Friend WithEvents lblBillLastProcessed As Label
+    Friend WithEvents gbBills As GroupBox
+    Friend WithEvents cmbBillAPAccount As ComboBox
+    Friend WithEvents lblBillAPAccount As Label
+    Friend WithEvents lblExciseCOGSAccount As Label
+    Friend WithEvents gbCashDrop As GroupBox
+    Friend WithEvents lblDropLastProcessed As Label
+    Friend WithEvents dtDropLastProcessed As DateTimePicker
+    Friend WithEvents cmbQBClass As ComboBox
+    Friend WithEvents lblQBClass As Label
+    Friend WithEvents cmbBillOverrideAccount As ComboBox
+    Friend WithEvents lblBillOverrideAccount As Label
+    Friend WithEvents lblDropXref As Label
+    Friend WithEvents dgvDropXref As DataGridView
+    Friend WithEvents tcEntity As TabControl
+    Friend WithEvents tcEntitySalesReceipts As TabPage
+    Friend WithEvents tcEntityBills As TabPage
+    Friend WithEvents tcEntityCashDrop As TabPage
+    Friend WithEvents cmbDropClearingAccount As ComboBox
+    Friend WithEvents lblDropClearingAccount As Label
+    Friend WithEvents tcEntityInvAdjust As TabPage
+    Friend WithEvents cbInvAdjust As GroupBox
+    Friend WithEvents cmbInvAdjustCOGSAccount As ComboBox
+    Friend WithEvents lblInvAdjustCOGSAccount As Label
+    Friend WithEvents cmbInvAdjustInvAssetAccount As ComboBox
+    Friend WithEvents lblInvAdjustInvAssetAccount As Label
+    Friend WithEvents lblInvAdjustXref As Label
+    Friend WithEvents dgvInvAdjustXref As DataGridView
+End Class

@@ -1,0 +1,42 @@
+Option Strict On
+
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+
+Partial Public Class Main
+    Inherits System.Windows.Forms.Form
+
+    Private dbErrMessage As String
+    Private hideGUI As Boolean
+
+    Private Sub btnProcessBills_Click(sender As Object, e As EventArgs) Handles btnProcessBills.Click
+
+        ' Any non-BlazeEntity item throws InvalidCastException here, while no selection passes
+        ' Nothing on to ProcessBills.
+        Dim selectedBlazeEntity As AppClassHelper.BlazeEntity = CType(cmbSelectLocation.SelectedItem, AppClassHelper.BlazeEntity)
+
+        ProcessBills(selectedBlazeEntity)
+
+        ' VB treats a Nothing string as equal to "", so an unset dbErrMessage also counts as
+        ' success; the message shows only when the GUI is not hidden.
+        If hideGUI = False And dbErrMessage = "" Then MessageBox.Show("Bills processing is completed", "Processing Complete", MessageBoxButtons.OK)
+
+        cmbSelectLocation.SelectedIndex = 0
+        lblQBFileStatus.ForeColor = Color.Black
+        lblQBFileStatus.Text = ""
+        ' The handler still holds the UI thread, so repaint the cleared label now.
+        lblQBFileStatus.Refresh()
+
+        pbTrxBatch.Visible = False
+        pbTrxID.Visible = False
+        dtpCutoffDate.Visible = False
+        dtReceipts.Visible = False
+        dtBills.Visible = False
+        cbSingleDate.Checked = False
+        cbCutoffDate.Checked = False
+
+        SetupLocationSelection()
+
+    End Sub
+
+End Class
