@@ -1,5 +1,8 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class Main
     Inherits System.Windows.Forms.Form
+
+    Private components As System.ComponentModel.IContainer
 
     Friend WithEvents AboutToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents panSelection As Panel

@@ -21,6 +21,26 @@ Partial Public Class Main
         ' success; the message shows only when the GUI is not hidden.
         If hideGUI = False And dbErrMessage = "" Then MessageBox.Show("Bills processing is completed", "Processing Complete", MessageBoxButtons.OK)
 
+        ResetForm()
+
+    End Sub
+
+    Private Sub btnProcessReceipts_Click(sender As Object, e As EventArgs) Handles btnProcessReceipts.Click
+
+        ProcessReceipts(CType(cmbSelectLocation.SelectedItem, AppClassHelper.BlazeEntity))
+
+        If hideGUI = False And dbErrMessage = "" Then MessageBox.Show("Receipts processing is completed", "Processing Complete", MessageBoxButtons.OK)
+
+        ResetForm()
+
+    End Sub
+
+    ''' <summary>
+    ''' Back to the state after start: the first location chosen, then the status cleared, the
+    ''' date options off and the location list set up again.
+    ''' </summary>
+    Private Sub ResetForm()
+
         cmbSelectLocation.SelectedIndex = 0
         lblQBFileStatus.ForeColor = Color.Black
         lblQBFileStatus.Text = ""

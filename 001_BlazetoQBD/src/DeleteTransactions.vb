@@ -1,0 +1,5 @@
+Public Class DeleteTransactions
+    Inherits Form
+    Friend Sub LoadSettings()
+    End Sub
+End Class
