@@ -64,6 +64,7 @@ Friend Module TestSupport
         Dim messages As New List(Of String)
         Dim handled As New HashSet(Of Form)
         Dim known As New HashSet(Of Form)(Application.OpenForms.OfType(Of Form)())
+        Dim failure As Exception = Nothing
         Using timer As New Timer With {.Interval = 40}
             AddHandler timer.Tick,
                 Sub()
@@ -74,7 +75,16 @@ Friend Module TestSupport
                             messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
                             f.DialogResult = answer
                         ElseIf onWindow IsNot Nothing Then
-                            onWindow(f)
+                            ' After this tick, so that the timer answers what the window opens.
+                            Dim window As Form = f
+                            f.BeginInvoke(Sub()
+                                              Try
+                                                  onWindow(window)
+                                              Catch ex As Exception
+                                                  failure = ex
+                                                  window.Close()
+                                              End Try
+                                          End Sub)
                         Else
                             f.Close()
                         End If
@@ -83,7 +93,31 @@ Friend Module TestSupport
             timer.Start()
             action()
         End Using
+        If failure IsNot Nothing Then Throw New Exception("In the window: " & failure.Message, failure)
         Return messages
     End Function
+
+    ''' <summary>Clicks a link label as the user does.</summary>
+    Friend Sub ClickLink(link As LinkLabel)
+        GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+    End Sub
+
+    ''' <summary>Moves the sample shop's sales so that its last day (15 December 2026) is yesterday.</summary>
+    Friend Sub ShiftSalesToYesterday(root As String)
+        Dim fileName As String = Path.Combine(root, "blaze", "greenleaf-main", "transactions.json")
+        Dim days As Integer = CInt((Date.Today.AddDays(-1) - #12/15/2026#).TotalDays)
+        Dim sales = Newtonsoft.Json.Linq.JArray.Parse(File.ReadAllText(fileName))
+        For Each sale In sales
+            sale("processedTime") = CDate(sale("processedTime")).AddDays(days)
+        Next
+        File.WriteAllText(fileName, sales.ToString())
+    End Sub
+
+    ''' <summary>Changes the stored settings of the sample copy before the program reads them.</summary>
+    Friend Sub ChangeSettings(root As String, change As Action(Of AppClassHelper.AppSettings))
+        Dim settings As New AppClassHelper.AppSettings(Path.Combine(root, "shared"))
+        change(settings)
+        settings.Save(Path.Combine(root, "shared", SettingsFileName))
+    End Sub
 
 End Module

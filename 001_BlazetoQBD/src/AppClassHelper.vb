@@ -8,7 +8,7 @@ Imports System.Xml.Serialization
 Public Class AppClassHelper
 
     Public Class AppSettings
-        Public Property LogFileRetention As Integer = 30
+        Public Property LogFileRetention As Integer
         Public Property TrxLogging As Boolean
         Public Property QBFileInfoList As New List(Of QBFileInfo)
         Public Property BlazeEntitySettings As New List(Of BlazeEntity)

@@ -11,9 +11,9 @@ Partial Public Class AppSettingsTree
             qbFileInfoList.Sort(Function(x, y) (x.QBCompanyname).CompareTo(y.QBCompanyname))
         End If
         ' Clearing first forces a rebind; reassigning the same list alone would not show the new
-        ' sort order.
+        ' sort order. A copy is bound, so no position kept for the old list outlives a removal.
         lbQBFiles.DataSource = Nothing
-        lbQBFiles.DataSource = qbFileInfoList
+        lbQBFiles.DataSource = qbFileInfoList.ToList()
         lbQBFiles.DisplayMember = "QBCompanyname"
         lbQBFiles.ValueMember = "Id"
 

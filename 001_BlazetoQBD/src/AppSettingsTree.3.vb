@@ -51,7 +51,7 @@ Partial Public Class AppSettingsTree
         End If
     End Sub
 
-    Private Sub BlazeToQBSettingsTree_FormClosed(sender As Object, e As FormClosedEventArgs)
+    Private Sub BlazeToQBSettingsTree_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         lblQBFileStatus.ForeColor = Color.Red
         lblQBFileStatus.Text = "Closing Connection to " & Path.GetFileName(ActiveQBFileAndPath)
         ' Forces the status text to paint before the connection close runs.
@@ -316,7 +316,7 @@ Partial Public Class AppSettingsTree
         If Not initializing Then dataChanged = True
     End Sub
 
-    Private Sub txtSharedFolder_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtSharedFolder_TextChanged(sender As Object, e As EventArgs) Handles txtSharedFolder.TextChanged
         If Not initializing Then dataChanged = True
     End Sub
 

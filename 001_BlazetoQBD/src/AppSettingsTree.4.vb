@@ -13,8 +13,7 @@ Partial Public Class AppSettingsTree
 
 #Region "BlazeEntity"
 
-    Private Sub lbEntity_SelectedIndexChanged(sender As Object, e As EventArgs)
-
+    Private Sub lbEntity_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lbEntity.SelectedIndexChanged
         ' NOTE:  This event is for changing from one Entity to another on the list box ('lbEntity' control).
 
         If initializing = False Then
@@ -241,6 +240,8 @@ Partial Public Class AppSettingsTree
                         If Not blazeQuery.Single.QbAdjItemID Is Nothing Then cmbAdjItem.SelectedValue = blazeQuery.Single.QbAdjItemID
                         If Not blazeQuery.Single.QbTipsItemID Is Nothing Then cmbTipsItem.SelectedValue = blazeQuery.Single.QbTipsItemID
                         If Not blazeQuery.Single.QbDeliveryDiscountItemID Is Nothing Then cmbDeliveryDiscountItem.SelectedValue = blazeQuery.Single.QbDeliveryDiscountItemID
+                        If Not blazeQuery.Single.QBInvAdjustInvAssetAccountID Is Nothing Then cmbInvAdjustInvAssetAccount.SelectedValue = blazeQuery.Single.QBInvAdjustInvAssetAccountID
+                        If Not blazeQuery.Single.QBInvAdjustCOGSAccountID Is Nothing Then cmbInvAdjustCOGSAccount.SelectedValue = blazeQuery.Single.QBInvAdjustCOGSAccountID
 
                         ' Optional items are selected only when their option is on, so a stored ID
                         ' for a disabled option is ignored.

@@ -252,6 +252,8 @@ Partial Public Class AppSettingsTree
             .QbAdjItemID = cmbAdjItem.SelectedValue
             .QbTipsItemID = cmbTipsItem.SelectedValue
             .QbDeliveryDiscountItemID = cmbDeliveryDiscountItem.SelectedValue
+            .QBInvAdjustInvAssetAccountID = cmbInvAdjustInvAssetAccount.SelectedValue
+            .QBInvAdjustCOGSAccountID = cmbInvAdjustCOGSAccount.SelectedValue
 
             ' With nothing selected, these fields get an empty string. The other item fields above
             ' take SelectedValue as it is.
@@ -339,7 +341,7 @@ Partial Public Class AppSettingsTree
 
     Private Sub btnEntityDelete_Click(sender As Object, e As EventArgs) Handles btnEntityDelete.Click
 
-        ' The index is valid because lbEntity is bound to entitySettingsList itself, so list
+        ' The index is valid because lbEntity is bound to a copy of entitySettingsList, so list
         ' positions match listbox positions. The button is disabled while nothing is selected.
         entitySettingsList.RemoveAt(lbEntity.SelectedIndex)
         ' The shortened list is saved before the listbox is rebound and the form cleared.
@@ -351,9 +353,10 @@ Partial Public Class AppSettingsTree
         ' This suppresses handlers that check the flag while the rebinding changes the selection.
         initializing = True
         ' Clearing DataSource first forces the listbox to rebind. Assigning the same list again
-        ' would not show added or removed entries.
+        ' would not show added or removed entries. A copy is bound, so no position kept for the old
+        ' list outlives a removal.
         lbEntity.DataSource = Nothing
-        lbEntity.DataSource = entitySettingsList
+        lbEntity.DataSource = entitySettingsList.ToList()
         lbEntity.DisplayMember = "EntityName"
         lbEntity.ValueMember = "Id"
         initializing = False

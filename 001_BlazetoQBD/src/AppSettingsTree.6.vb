@@ -40,7 +40,7 @@ Partial Public Class AppSettingsTree
         If Not initializing Then currentEntity.QBClassID = cmbQBClass.SelectedValue
     End Sub
 
-    Private Sub dtReceiptLastProcessed_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub dtReceiptLastProcessed_ValueChanged(sender As Object, e As EventArgs) Handles dtReceiptLastProcessed.ValueChanged
         ' Only the date part is kept; the time of day is dropped.
         If Not initializing Then currentEntity.ReceiptLastProcessed = dtReceiptLastProcessed.Value.Date
     End Sub
@@ -59,7 +59,7 @@ Partial Public Class AppSettingsTree
         If Not initializing Then currentEntity.InvAdjustLastProcessed = dtInvAdjustProcessed.Value.Date
     End Sub
 
-    Private Sub cmbSalesRecCustomer_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbSalesRecCustomer_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbSalesRecCustomer.SelectedIndexChanged
         If Not initializing Then currentEntity.QBReceiptCustomerItemID = cmbSalesRecCustomer.SelectedValue
     End Sub
 
@@ -67,7 +67,7 @@ Partial Public Class AppSettingsTree
         If Not initializing Then currentEntity.QBDepositToAccountID = cmbDepositToAcct.SelectedValue
     End Sub
 
-    Private Sub cmbSubtotalItem_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbSubtotalItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbSubtotalItem.SelectedIndexChanged
         If Not initializing Then currentEntity.QBSubtotalItemID = cmbSubtotalItem.SelectedValue
     End Sub
     Private Sub cmbLoyaltyItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbLoyaltyItem.SelectedIndexChanged
@@ -90,18 +90,18 @@ Partial Public Class AppSettingsTree
         If Not initializing Then currentEntity.QbAdjustmentItemID = cmbAdjustmentItem.SelectedValue
     End Sub
 
-    Private Sub cmbSalesTaxOffestItem_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbSalesTaxOffestItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbTotalSalesOffestItem.SelectedIndexChanged
         If Not initializing Then currentEntity.QBTotalSalesOffsetItemID = cmbTotalSalesOffestItem.SelectedValue
     End Sub
-    Private Sub cmbAdjItem_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbAdjItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbAdjItem.SelectedIndexChanged
         If Not initializing Then currentEntity.QbAdjItemID = cmbAdjItem.SelectedValue
     End Sub
 
-    Private Sub cmbTipsItem_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbTipsItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbTipsItem.SelectedIndexChanged
         If Not initializing Then currentEntity.QbTipsItemID = cmbTipsItem.SelectedValue
     End Sub
 
-    Private Sub cmbDeliveryDiscountItem_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbDeliveryDiscountItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbDeliveryDiscountItem.SelectedIndexChanged
         If Not initializing Then currentEntity.QbDeliveryDiscountItemID = cmbDeliveryDiscountItem.SelectedValue
     End Sub
 
@@ -147,7 +147,7 @@ Partial Public Class AppSettingsTree
         End If
     End Sub
 
-    Private Sub cbRoundUp_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbRoundUp_CheckedChanged(sender As Object, e As EventArgs) Handles cbRoundUp.CheckedChanged
         If Not initializing Then
             If qbRoundUpItemList.Count = 0 And cbRoundUp.Checked = True Then
                 cbRoundUp.Checked = False
@@ -180,7 +180,7 @@ Partial Public Class AppSettingsTree
         End If
     End Sub
 
-    Private Sub cmbRoundUpItem_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbRoundUpItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbRoundUpItem.SelectedIndexChanged
         If Not initializing Then
             If cmbRoundUpItem.SelectedIndex >= 0 Then
                 currentEntity.QbRoundUpItemID = cmbRoundUpItem.SelectedValue
@@ -193,12 +193,20 @@ Partial Public Class AppSettingsTree
     Private Sub cmbBillAPAccount_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbBillAPAccount.SelectedIndexChanged
         If Not initializing Then currentEntity.QBBillAPAccountID = cmbBillAPAccount.SelectedValue
     End Sub
-    Private Sub cmbBillExciseCOGSAccount_SelectedIndexChanged_1(sender As Object, e As EventArgs)
+    Private Sub cmbBillExciseCOGSAccount_SelectedIndexChanged_1(sender As Object, e As EventArgs) Handles cmbBillExciseCOGSAccount.SelectedIndexChanged
         If Not initializing Then currentEntity.QBBillExciseCOGSAccountID = cmbBillExciseCOGSAccount.SelectedValue
     End Sub
 
-    Private Sub cmbBillFeesAccount_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbBillFeesAccount_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbBillFeesAccount.SelectedIndexChanged
         If Not initializing Then currentEntity.QbBillFeesAccountID = cmbBillFeesAccount.SelectedValue
+    End Sub
+
+    Private Sub cmbInvAdjustInvAssetAccount_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbInvAdjustInvAssetAccount.SelectedIndexChanged
+        If Not initializing Then currentEntity.QBInvAdjustInvAssetAccountID = cmbInvAdjustInvAssetAccount.SelectedValue
+    End Sub
+
+    Private Sub cmbInvAdjustCOGSAccount_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbInvAdjustCOGSAccount.SelectedIndexChanged
+        If Not initializing Then currentEntity.QBInvAdjustCOGSAccountID = cmbInvAdjustCOGSAccount.SelectedValue
     End Sub
 
     Private Sub cmbBillOverrideAccount_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbBillOverrideAccount.SelectedIndexChanged
@@ -474,6 +482,7 @@ Partial Public Class AppSettingsTree
             currentQBFileInfo.Active = True
         End If
         qbFileInfoList.Add(currentQBFileInfo)
+        initialQBFileInfo = currentQBFileInfo
     End Sub
 
     Private Sub btnDelete_Click(sender As Object, e As EventArgs) Handles btnDelete.Click
@@ -512,6 +521,7 @@ Partial Public Class AppSettingsTree
 
             If lbQBFiles.SelectedIndex >= 0 Then
                 currentQBFileInfo = New AppClassHelper.QBFileInfo
+                initialQBFileInfo = currentQBFileInfo
                 ' Settings are re-read from the common data folder, so the fields show what is on
                 ' disk and not unsaved in-memory edits.
                 appSettings = New AppClassHelper.AppSettings(My.Settings.CommonDataFolder)

@@ -42,7 +42,7 @@ Partial Public Class AppSettingsTree
 
 #End Region
 
-    Private Sub cbBreakoutAdultMedical_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbBreakoutAdultMedical_CheckedChanged(sender As Object, e As EventArgs) Handles cbBreakoutAdultMedical.CheckedChanged
         If initializing = False Then
             ' Unchecking clears both grouping choices on the form and in the entity, so no
             ' grouping value is kept while breakout is off.
@@ -68,8 +68,7 @@ Partial Public Class AppSettingsTree
         End If
     End Sub
 
-    Private Sub cmbGroupAdultMedicalBy_SelectedIndexChanged(sender As Object, e As EventArgs)
-
+    Private Sub cmbGroupAdultMedicalBy_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbGroupAdultMedicalBy.SelectedIndexChanged
         If initializing = False Then
             ' With no selection, SelectedItem is Nothing, so the entity value becomes Nothing
             ' rather than an empty string.
@@ -78,7 +77,7 @@ Partial Public Class AppSettingsTree
 
     End Sub
 
-    Private Sub cmbGroupMedicalThirdParty_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbGroupMedicalThirdParty_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbGroupMedicalThirdParty.SelectedIndexChanged
         If initializing = False Then
             currentEntity.GroupMedicalThirdPartyBy = CType(cmbGroupMedicalThirdParty.SelectedItem, String)
         End If
@@ -91,7 +90,8 @@ Partial Public Class AppSettingsTree
         cmbDiscountItem.DrawItem, cmbCardFeesItem.DrawItem, cmbDeliveryFeesItem.DrawItem,
         cmbBillOverrideAccount.DrawItem, cmbBillAPAccount.DrawItem,
         cmbInvAdjustCOGSAccount.DrawItem, cmbInvAdjustInvAssetAccount.DrawItem,
-         cmbReturnItem.DrawItem, cmbDropClearingAccount.DrawItem
+         cmbReturnItem.DrawItem, cmbDropClearingAccount.DrawItem, cmbSalesRecCustomer.DrawItem,
+        cmbSubtotalItem.DrawItem, cmbTotalSalesOffestItem.DrawItem, cmbBillFeesAccount.DrawItem
 
         ' DrawItem can be raised with Index -1 when there is no item to draw, and Items(-1) would
         ' throw.
@@ -118,15 +118,15 @@ Partial Public Class AppSettingsTree
          cmbDiscountItem.DropDownClosed, cmbCardFeesItem.DropDownClosed, cmbDeliveryFeesItem.DropDownClosed,
          cmbBillOverrideAccount.DropDownClosed, cmbBillAPAccount.DropDownClosed,
             cmbInvAdjustCOGSAccount.DropDownClosed, cmbInvAdjustInvAssetAccount.DropDownClosed,
-              cmbReturnItem.DropDownClosed, cmbDropClearingAccount.DropDownClosed
+              cmbReturnItem.DropDownClosed, cmbDropClearingAccount.DropDownClosed, cmbSalesRecCustomer.DropDownClosed,
+        cmbSubtotalItem.DropDownClosed, cmbTotalSalesOffestItem.DropDownClosed, cmbBillFeesAccount.DropDownClosed
 
         Dim comboBox As System.Windows.Forms.ComboBox = TryCast(sender, System.Windows.Forms.ComboBox)
         ' Removes the tooltip left by DrawItem once the list closes.
         ToolTip1.Hide(comboBox)
     End Sub
 
-    Private Sub lnkMapProducts_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
-
+    Private Sub lnkMapProducts_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkMapProducts.LinkClicked
         Dim products As ProductItemMap = New ProductItemMap()
 
         ' ShowDialog blocks until the product map closes, so the link is marked visited only
@@ -139,25 +139,25 @@ Partial Public Class AppSettingsTree
 
 #End Region
 
-    Private Sub cbExciseinSaleAmt_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbExciseinSaleAmt_CheckedChanged(sender As Object, e As EventArgs) Handles cbExciseinSaleAmt.CheckedChanged
         If initializing = False Then
             currentEntity.ExciseinSaleAmount = cbExciseinSaleAmt.Checked
         End If
     End Sub
 
-    Private Sub cbSeparateTax_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbSeparateTax_CheckedChanged(sender As Object, e As EventArgs) Handles cbSeparateTax.CheckedChanged
         If initializing = False Then
             currentEntity.SeparateTax = cbSeparateTax.Checked
         End If
     End Sub
 
-    Private Sub cbAlwaysUsePONo_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbAlwaysUsePONo_CheckedChanged(sender As Object, e As EventArgs) Handles cbAlwaysUsePONo.CheckedChanged
         If initializing = False Then
             currentEntity.AlwaysUsePONo = cbAlwaysUsePONo.Checked
         End If
     End Sub
 
-    Private Sub cmbBillDate_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbBillDate_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbBillDate.SelectedIndexChanged
         ' There is no initializing check here, so any change to the combo, even during setup,
         ' writes BillDate.
         currentEntity.BillDate = CType(cmbBillDate.SelectedItem, String)

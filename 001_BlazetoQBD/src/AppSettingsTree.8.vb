@@ -10,6 +10,7 @@ Partial Public Class AppSettingsTree
     ''' </summary>
     Private Sub AppSettingsTree_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         initializing = True
+        currentEntity = New AppClassHelper.BlazeEntity
         origAppFolder = appFolder
         txtSharedFolder.Text = appFolder
         txtLogRetention.Text = appSettings.LogFileRetention.ToString
@@ -34,6 +35,7 @@ Partial Public Class AppSettingsTree
 
         UpdateQBControls()
         ResetEntity()
+        btnEntityAddUpdate.Enabled = False
         ClearQBInfoFields()
         dataChanged = False
 

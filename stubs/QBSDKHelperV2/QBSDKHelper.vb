@@ -116,6 +116,10 @@ Namespace QBSDKHelper
         <XmlAttribute> Public Property Name As String
         <XmlAttribute> Public Property FullName As String
         <XmlAttribute> Public Property IsActive As Boolean = True
+
+        Public Overrides Function ToString() As String
+            Return FullName
+        End Function
     End Class
 
     Public Class Account
