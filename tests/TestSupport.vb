@@ -120,4 +120,25 @@ Friend Module TestSupport
         settings.Save(Path.Combine(root, "shared", SettingsFileName))
     End Sub
 
+    ''' <summary>The lines (description: amount) of the transactions of a type with a RefNumber in
+    ''' the sample copy's company file; lines of the same description add up.</summary>
+    Friend Function CompanyLines(root As String, txnType As String, refNumber As String) As Dictionary(Of String, Decimal)
+        Return CompanyFile(root).Root.Elements(txnType).Where(Function(t) CStr(t.Attribute("RefNumber")) = refNumber).
+            SelectMany(Function(t) t.Elements("Line")).GroupBy(Function(l) CStr(l.Attribute("Desc"))).
+            ToDictionary(Function(g) g.Key, Function(g) g.Sum(Function(l) CDec(l.Attribute("Amount"))))
+    End Function
+
+    Friend Function CompanyFile(root As String) As XDocument
+        Return XDocument.Load(Path.Combine(root, "qb", "GreenLeaf.qbw.xml"))
+    End Function
+
+    ''' <summary>The RefNumbers of the transactions of a type in the sample copy's company file.</summary>
+    Friend Function RefNumbers(root As String, txnType As String) As IEnumerable(Of String)
+        Return CompanyFile(root).Root.Elements(txnType).Select(Function(t) CStr(t.Attribute("RefNumber")))
+    End Function
+
+    Friend Function TodaysLog(root As String) As String
+        Return File.ReadAllText(Path.Combine(root, "shared", "Logs", Blaze_to_QBD.My.MyProject.Application.Info.ProductName & "_" & Date.Today.ToString("yyyyMMdd") & ".log"))
+    End Function
+
 End Module

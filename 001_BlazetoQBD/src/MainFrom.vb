@@ -45,6 +45,9 @@ Partial Public Class Main
         For Each be As BlazeEntity In appSettings.BlazeEntitySettings
             cmbSelectLocation.Items.Add(be)
         Next
+        cmbSelectLocation.Text = ""
+        lblReceiptsProcessed.Text = ""
+        lblBillsProcessed.Text = ""
         lblStatus.Text = ""
         lblAllEntitiesStatus.Text = ""
         lbltrxBatch.Text = ""
