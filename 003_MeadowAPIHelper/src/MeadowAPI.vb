@@ -50,9 +50,10 @@ Public Class MeadowAPI
 
     End Sub
     ''' <summary>
-    ''' Set isTestAPI to send requests to the staging host instead of production.
+    ''' Set isTestAPI to send requests to the staging host instead of production. A baseURL (ending
+    ''' in "/") sends them to that host instead, such as a service standing in for Meadow.
     ''' </summary>
-    Public Sub New(ByVal clientKey As String, Optional ByVal isTestAPI As Boolean = False)
+    Public Sub New(ByVal clientKey As String, Optional ByVal isTestAPI As Boolean = False, Optional ByVal baseURL As String = "")
         _sandboxConsumerKey = "YOUR_SANDBOX_CONSUMER_KEY"
         _consumerKey = "YOUR_CONSUMER_KEY"
         _sandboxURL = "https://api-staging.getmeadow.com/"
@@ -71,6 +72,7 @@ Public Class MeadowAPI
             _consumerKey = _sandboxConsumerKey
             _baseURL = _sandboxURL
         End If
+        If Not String.IsNullOrEmpty(baseURL) Then _baseURL = baseURL
     End Sub
 #End Region
 
