@@ -45,7 +45,6 @@ Public Class BlazeAPI
     Public Class APIProduct
         Public Class Product
             Public Property id As String
-            Public Property name As String
             Public Property categoryId As String
             Public Property category As Category
         End Class
@@ -61,13 +60,11 @@ Public Class BlazeAPI
 
     Public Class APITransactions
         Public Class Transaction
-            Public Property total As Integer
             Public Property values As New List(Of Value)
         End Class
 
         ''' <summary>One completed sale or refund.</summary>
         Public Class Value
-            Public Property id As String
             Public Property transNo As String
             ''' <summary>"Sale" or "Refund".</summary>
             Public Property transType As String
@@ -92,7 +89,6 @@ Public Class BlazeAPI
 
         Public Class CartItem
             Public Property productId As String
-            Public Property quantity As Decimal
             ''' <summary>Quantity times unit price, before the line discount.</summary>
             Public Property sales As Decimal
             Public Property discount As Decimal
@@ -115,7 +111,7 @@ Public Class BlazeAPI
             Dim day As Date = Date.Parse([date]).Date
             Dim ofDay = Load(Of List(Of Value))(shopKey, "transactions.json").Where(Function(t) t.processedTime.Date = day).
                 OrderBy(Function(t) t.processedTime).ThenBy(Function(t) t.transNo).ToList()
-            Return New Transaction With {.total = ofDay.Count, .values = ofDay.Skip(CInt(offset)).Take(CInt(limit)).ToList()}
+            Return New Transaction With {.values = ofDay.Skip(CInt(offset)).Take(CInt(limit)).ToList()}
         End Function
     End Class
 
@@ -138,7 +134,6 @@ Public Class BlazeAPI
         End Class
 
         Public Class PurchaseOrder
-            Public Property id As String
             Public Property poNumber As String
             Public Property vendorId As String
             Public Property vendorInvoiceNumber As String

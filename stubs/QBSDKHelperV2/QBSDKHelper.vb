@@ -263,7 +263,6 @@ Namespace QBSDKHelper
     Public Class TxnLine
         <XmlAttribute> Public Property ItemListID As String
         <XmlAttribute> Public Property AccountListID As String
-        <XmlAttribute> Public Property ClassListID As String
         <XmlAttribute> Public Property Desc As String
         <XmlAttribute> Public Property Amount As Decimal
         ''' <summary>Journal entry lines: True for a debit, False for a credit.</summary>
@@ -293,7 +292,7 @@ Namespace QBSDKHelper
         End Function
 
         Protected Overridable Function OptionalRefs() As List(Of String)
-            Return Lines.Select(Function(l) l.ClassListID).ToList()
+            Return New List(Of String)
         End Function
 
         ''' <summary>Writes the transaction and returns its TxnID. A missing required reference or
@@ -341,9 +340,7 @@ Namespace QBSDKHelper
         End Function
 
         Protected Overrides Function OptionalRefs() As List(Of String)
-            Dim refs = MyBase.OptionalRefs()
-            refs.Add(ClassListID)
-            Return refs
+            Return New List(Of String) From {ClassListID}
         End Function
     End Class
 
