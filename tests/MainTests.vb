@@ -56,6 +56,27 @@ Public Class MainTests
     End Sub
 
     <Fact>
+    Public Sub HelpAboutViewLogFilesAndExit()
+        NewSample()
+        Dim info = Blaze_to_QBD.My.MyProject.Application.Info
+        Using frm As Main = StartMain()
+            Assert.Equal({info.ProductName & vbLf & "Version " & info.Version.ToString}, Answering(Sub() frm.AboutToolStripMenuItem.PerformClick()))
+            Dim fileDialog As Form = Nothing
+            Answering(Sub() frm.ViewLogFilesToolStripMenuItem.PerformClick(), onWindow:=Sub(window)
+                                                                                        fileDialog = window
+                                                                                        window.Close()
+                                                                                    End Sub)
+            Assert.NotNull(fileDialog)
+            frm.btnExit.PerformClick()
+            Assert.False(frm.Visible)
+        End Using
+        Using frm As Main = StartMain()
+            frm.menuFileExit.PerformClick()
+            Assert.False(frm.Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SettingsXmlRoundTripKeepsEveryValue()
         Dim root As String = NewSample()
         Dim loaded As New AppClassHelper.AppSettings(Path.Combine(root, "shared"))
