@@ -38,8 +38,7 @@ Friend Module TestSupport
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             File.Copy(source, target)
         Next
-        File.Move(Path.Combine(root, "shared", "BlazetoQBD.XML"), Path.Combine(root, "shared", SettingsFileName & ".tmp"))
-        File.Move(Path.Combine(root, "shared", SettingsFileName & ".tmp"), Path.Combine(root, "shared", SettingsFileName))
+        If SettingsFileName <> "BlazetoQBD.XML" Then File.Move(Path.Combine(root, "shared", "BlazetoQBD.XML"), Path.Combine(root, "shared", SettingsFileName))
         Environment.SetEnvironmentVariable("BLAZE_DATA_DIR", Path.Combine(root, "blaze"))
         Environment.SetEnvironmentVariable("QB_OPEN_COMPANY_FILE", Path.Combine(root, "qb", "GreenLeaf.qbw.xml"))
         Environment.CurrentDirectory = Path.Combine(root, "shared")

@@ -30,10 +30,7 @@ Partial Public Class Main
                 lbltrxID.Refresh()
                 If appSettings.TrxLogging Then CommonMethod.LogEntry(logFile, "Transaction " & sale.transNo & " " & sale.transType & " " & sale.consumerType & " " & sale.cart.paymentOption & " " & sale.cart.total)
                 For Each item As CartItem In sale.cart.items
-                    If Not productTypes.ContainsKey(item.productId) Then
-                        Dim product = GetProduct(item.productId, be.ShopKey)
-                        productTypes(item.productId) = If(product Is Nothing OrElse product.category Is Nothing, "Uncategorized", product.category.name)
-                    End If
+                    AddProductType(productTypes, item.productId, be.ShopKey)
                 Next
                 IncrementProgressBar(pbTrxID)
             Next
@@ -243,6 +240,13 @@ Partial Public Class Main
         Loop
         Return days
     End Function
+
+    ''' <summary>Notes the product type (its Blaze category) of a product not yet looked up.</summary>
+    Private Sub AddProductType(productTypes As Dictionary(Of String, String), productId As String, shopKey As String)
+        If productTypes.ContainsKey(productId) Then Exit Sub
+        Dim product = GetProduct(productId, shopKey)
+        productTypes(productId) = If(product Is Nothing OrElse product.category Is Nothing, "Uncategorized", product.category.name)
+    End Sub
 
     ''' <summary>Logs and (with the window shown) shows QuickBooks's refusal.</summary>
     Private Sub ReportQBError(what As String)

@@ -89,9 +89,8 @@ Partial Public Class Main
     ''' </summary>
     Private Function BillLines(be As BlazeEntity, po As PurchaseOrder, productTypes As Dictionary(Of String, String)) As List(Of TxnLine)
         Dim lines As New List(Of TxnLine)
-        For Each item In po.items.Where(Function(x) Not productTypes.ContainsKey(x.productId))
-            Dim product = GetProduct(item.productId, be.ShopKey)
-            productTypes(item.productId) = If(product Is Nothing OrElse product.category Is Nothing, "Uncategorized", product.category.name)
+        For Each item In po.items
+            AddProductType(productTypes, item.productId, be.ShopKey)
         Next
         For Each type In po.items.GroupBy(Function(x) productTypes(x.productId)).OrderBy(Function(g) g.Key)
             Dim account As String = be.QBBillOverrideAccountID
