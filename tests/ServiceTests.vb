@@ -155,6 +155,8 @@ Public Class MeadowTests
         Assert.Equal({"o-9002", "o-9003"}, meadow.GetOrders(#12/14/2026#).Select(Function(o) o.id))
         Assert.Equal({"o-9001", "o-9002", "o-9003", "o-9004"}, meadow.GetOrders(#12/15/2026#, #12/12/2026#).Select(Function(o) o.id))
         Assert.Equal("Di Hart", meadow.GetOrderById("o-9004").customerName)
+        ' o-9005, placed on 12/15 and not yet fulfilled, is left out of the list above but found by its id.
+        Assert.Equal("open", meadow.GetOrderById("o-9005").status)
         Assert.Throws(Of Exception)(Function() meadow.GetOrderById("o-0000"))
     End Sub
 

@@ -130,9 +130,9 @@ Module Program
 
     ''' <summary>
     ''' Meadow: the organization, and customers, orders, returns, purchase orders (newest first, a
-    ''' page at a time, from the startingOn date or after the startingAfter id, or one by its id as
-    ''' in customers/{id} and orders/{id}/detail) and products, for known consumer and client keys
-    ''' only.
+    ''' page at a time, from the startingOn date or after the startingAfter id, orders with
+    ''' fulfilledOnly=true only those fulfilled; or one by its id as in customers/{id} and
+    ''' orders/{id}/detail) and products, for known consumer and client keys only.
     ''' </summary>
     Private Function Meadow(request As HttpListenerRequest, route As String, ByRef status As Integer) As JToken
         Dim meadowData As JObject = Load("meadow.json")
@@ -149,12 +149,13 @@ Module Program
         If Not tables.ContainsKey(parts(0)) Then Return Answer(status, 404, "Not Found")
 
         Dim dateField As String = tables(parts(0))
-        Dim records = meadowData(parts(0)).OrderByDescending(Function(r) CDate(r(dateField))).ThenByDescending(Function(r) CStr(r("id"))).ToList()
         If parts.Length > 1 Then
-            Dim record = records.FirstOrDefault(Function(r) CStr(r("id")) = parts(1))
+            Dim record = meadowData(parts(0)).FirstOrDefault(Function(r) CStr(r("id")) = parts(1))
             If record Is Nothing Then Return Answer(status, 404, "Not Found")
             Return New JObject From {{"data", record}}
         End If
+        Dim records = meadowData(parts(0)).Where(Function(r) request.QueryString("fulfilledOnly") <> "true" OrElse r(dateField) IsNot Nothing).
+            OrderByDescending(Function(r) CDate(r(dateField))).ThenByDescending(Function(r) CStr(r("id"))).ToList()
         If request.QueryString("startingOn") IsNot Nothing Then
             Dim startingOn As Date = Date.Parse(request.QueryString("startingOn"))
             records = records.Where(Function(r) CDate(r(dateField)).Date <= startingOn).ToList()
