@@ -44,6 +44,11 @@ Public Class MainTests
             Assert.Equal(#12/12/2026#.ToShortDateString, frm.lblReceiptsProcessed.Text)
             Assert.Equal("GreenLeaf.qbw.xml", frm.lblQBFileStatus.Text)
             Assert.Equal(Color.Green, frm.lblQBFileStatus.ForeColor)
+            ' Opening the file that is open already closes the earlier connection.
+            Dim opened = AppMethodHelper.qbconn
+            frm.OpenQBFile(AppMethodHelper.ActiveQBFileAndPath)
+            Assert.Null(opened.CurrentQBCompanyFileName())
+            Assert.Equal("GreenLeaf.qbw.xml", frm.lblQBFileStatus.Text)
 
             ' A company file that is not there is not connected.
             Dim entity = CType(frm.cmbSelectLocation.Items(0), AppClassHelper.BlazeEntity)

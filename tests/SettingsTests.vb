@@ -160,18 +160,26 @@ Public Class SettingsTests
                                  Dim east = copy.BlazeEntitySettings(0)
                                  east.Id = Guid.NewGuid()
                                  east.EntityName = "Green Leaf East"
+                                 east.QBFullFileName = Nothing
+                                 settings.BlazeEntitySettings(0).InvAdjustLastProcessed = #12/1/2026#
                                  settings.BlazeEntitySettings.Insert(0, east)
                              End Sub)
         Using frm = OpenSettings("Entity")
+            frm.lbEntity.SelectedIndex = 1
+            ' An entity with no company file shows none, after one that has a file.
             frm.lbEntity.SelectedIndex = 0
             Assert.Equal("Green Leaf East", frm.txtEntityName.Text)
+            Assert.Equal("", frm.cmbEntityQBFile.SelectedValue)
+            Assert.Equal("Not Connected", frm.lblQBFileStatus.Text)
             frm.btnEntityDelete.PerformClick()
             Assert.Equal({"Green Leaf Main"}, Stored(root).BlazeEntitySettings.Select(Function(be) be.EntityName))
 
             frm.lbEntity.SelectedIndex = 0
+            Assert.Equal(#12/1/2026#, frm.dtInvAdjustProcessed.Value)
             Assert.Equal("Reset", frm.btnEntityClear.Text)
             frm.btnEntityClear.PerformClick()
             Assert.Equal("", frm.txtEntityName.Text)
+            Assert.Equal(frm.dtInvAdjustProcessed.MinDate, frm.dtInvAdjustProcessed.Value)
             Assert.Equal(-1, frm.lbEntity.SelectedIndex)
             Assert.Equal("Add", frm.btnEntityAddUpdate.Text)
             Assert.Equal("Not Connected", frm.lblQBFileStatus.Text)
@@ -298,9 +306,19 @@ Public Class SettingsTests
                     grid.Rows(1).Cells(0).Value = "cash "
                     grid.Rows(1).Cells(2).Value = "8000004C-1700000000"
                     map.btnUpdate.PerformClick()
+                    ' A row typed on the new-row line starts with no items chosen.
+                    grid.Rows(1).Cells(0).Value = "Credit Card"
+                    grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells(0)
+                    grid.BeginEdit(True)
+                    grid.EditingControl.Text = "Check"
+                    grid.NotifyCurrentCellDirty(True)
+                    grid.EndEdit()
+                    grid.Rows(2).Cells(1).Value = "80000050-1700000000"
+                    map.btnUpdate.PerformClick()
                     map.btnExit.PerformClick()
                 End Sub)
-            Assert.Equal({"QuickBooks Payment Item and Offset Item must be selected", "The blaze Payment 'cash' is already in the cross reference table."}, said)
+            Assert.Equal({"QuickBooks Payment Item and Offset Item must be selected", "The blaze Payment 'cash' is already in the cross reference table.",
+                          "QuickBooks Payment Item and Offset Item must be selected"}, said)
             Assert.Equal("Credit Card", frm.currentEntity.PaymentItemXref(1).BlazeValue)
         End Using
     End Sub
@@ -341,13 +359,48 @@ Public Class SettingsTests
                     rows(0).Cells(2).Value = "8000000A-1700000000"
                     rows(1).Cells(1).Value = "80000005-1700000000"
                     rows(1).Cells(2).Value = "8000000B-1700000000"
+                    ' A row with its accounts but no product type is kept with an empty type.
+                    Dim untyped = map.dgvProductMap.Rows(map.dgvProductMap.Rows.Add())
+                    untyped.Cells(1).Value = "80000004-1700000000"
+                    untyped.Cells(2).Value = "8000000A-1700000000"
                     map.btnUpdate.PerformClick()
                 End Sub)
             frm.btnEntityAddUpdate.PerformClick()
         End Using
         Dim products = Entity(root, "Green Leaf Main").ProductXref
-        Assert.Equal({"Edibles", "Flower"}, products.Select(Function(p) p.BlazeValue))
-        Assert.Equal("8000000A-1700000000", products(1).QbCostOfGoodsSoldListID)
+        Assert.Equal({"", "Edibles", "Flower"}, products.Select(Function(p) p.BlazeValue))
+        Assert.Equal("8000000A-1700000000", products(2).QbCostOfGoodsSoldListID)
+    End Sub
+
+    <Fact>
+    Public Sub MapsOfferNotSelectedWhenTheFileHasOneAssetAccountAndOneOtherCharge()
+        Dim root As String = NewSample()
+        Dim company = CompanyFile(root)
+        For Each entry In company.Root.Elements("ItemOtherCharge").Skip(1).Concat(company.Root.Elements("Account").Where(Function(a) CStr(a.Attribute("AccountType")) = "OtherCurrentAsset").Skip(1))
+            entry.SetAttributeValue("IsActive", "false")
+        Next
+        company.Save(Path.Combine(root, "qb", "GreenLeaf.qbw.xml"))
+        Using frm = OpenSettings("Entity")
+            frm.lbEntity.SelectedIndex = 0
+            Answering(Sub() ClickLink(frm.lnkMapTaxes), onWindow:=
+                Sub(window)
+                    Dim federal = CType(window, TaxItemMap).dgvTaxItemMap.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(1).Value) = "Federal")
+                    Assert.Equal("<Not Selected>", federal.Cells(2).FormattedValue)
+                    window.Close()
+                End Sub)
+            Dim said = Answering(Sub() ClickLink(frm.lnkMapProducts), onWindow:=
+                Sub(window)
+                    Dim map = CType(window, ProductItemMap)
+                    map.btnRefresh.PerformClick()
+                    For Each row As DataGridViewRow In map.dgvProductMap.Rows
+                        If Not row.IsNewRow Then row.Cells(2).Value = "8000000A-1700000000"
+                    Next
+                    map.btnUpdate.PerformClick()
+                    map.btnExit.PerformClick()
+                End Sub)
+            Assert.Equal({"QuickBooks Inventory Asset and Cost of Goods Sold accounts must be selected"}, said)
+            Assert.Empty(frm.currentEntity.ProductXref)
+        End Using
     End Sub
 
     <Fact>

@@ -85,6 +85,8 @@ Partial Public Class AppSettingsTree
 
                     If Not blazeQuery.Single.QBFullFileName Is Nothing Then
                         Me.cmbEntityQBFile.SelectedValue = blazeQuery.Single.QBFullFileName
+                    Else
+                        Me.cmbEntityQBFile.SelectedIndex = 0
                     End If
 
                     ' An unset date is shown as the picker's MinDate. A DateTimePicker rejects any
@@ -188,7 +190,7 @@ Partial Public Class AppSettingsTree
 
                     ' Selecting an entity on a different company file closes the open connection
                     ' first, so the item and account lists are not taken from the previous file.
-                    If Not blazeQuery.Single.QBFullFileName.Equals(ActiveQBFileAndPath) Then
+                    If blazeQuery.Single.QBFullFileName <> ActiveQBFileAndPath Then
 
                         If Not String.IsNullOrEmpty(ActiveQBFileAndPath) Then
                             lblQBFileStatus.ForeColor = Color.Red
@@ -423,6 +425,7 @@ Partial Public Class AppSettingsTree
                 ' unvisited.
                 Me.lnkMapPayments.LinkVisited = False
                 Me.lnkMapTaxes.LinkVisited = False
+                Me.lnkMapProducts.LinkVisited = False
 
             End If
 

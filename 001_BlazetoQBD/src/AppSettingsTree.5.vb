@@ -59,6 +59,7 @@ Partial Public Class AppSettingsTree
         dtBillLastProcessed.Value = dtBillLastProcessed.MinDate
         dtBillCreditLastProcessed.Value = dtBillCreditLastProcessed.MinDate
         dtDropLastProcessed.Value = dtDropLastProcessed.MinDate
+        dtInvAdjustProcessed.Value = dtInvAdjustProcessed.MinDate
 
         cbAlwaysUsePONo.Checked = False
         btnEntityAddUpdate.Text = "Add"
@@ -298,13 +299,12 @@ Partial Public Class AppSettingsTree
                 .QBDropClearingAccountID = cmbDropClearingAccount.SelectedValue
 
                 Dim list As New List(Of BlazeXref)
-                ' The grid's blank new-entry row is skipped. Every other row needs both cells
-                ' filled, because ToString is called on each value.
+                ' The grid's blank new-entry row is skipped. An empty cell gives an empty value.
                 For Each row As DataGridViewRow In dgvDropXref.Rows
                     If row.IsNewRow = False Then
                         Dim blzUOM As New BlazeXref
-                        blzUOM.BlazeValue = row.Cells(BlazeCashDropToFromIdx).Value.ToString.Trim
-                        blzUOM.QBListID = row.Cells(qbCashDropAcctIdx).Value.ToString
+                        blzUOM.BlazeValue = If(row.Cells(BlazeCashDropToFromIdx).Value, "").ToString.Trim
+                        blzUOM.QBListID = If(row.Cells(qbCashDropAcctIdx).Value, "").ToString
                         list.Add(blzUOM)
                     End If
                 Next
@@ -322,8 +322,8 @@ Partial Public Class AppSettingsTree
                 For Each row As DataGridViewRow In dgvInvAdjustXref.Rows
                     If row.IsNewRow = False Then
                         Dim blzUOM As New BlazeXref
-                        blzUOM.BlazeValue = row.Cells(BlazeInvAdjustReasonIdx).Value.ToString.Trim
-                        blzUOM.QBListID = row.Cells(qbInvAdjustReasonAcctIdx).Value.ToString
+                        blzUOM.BlazeValue = If(row.Cells(BlazeInvAdjustReasonIdx).Value, "").ToString.Trim
+                        blzUOM.QBListID = If(row.Cells(qbInvAdjustReasonAcctIdx).Value, "").ToString
                         list.Add(blzUOM)
                     End If
                 Next
@@ -562,7 +562,7 @@ Partial Public Class AppSettingsTree
     End Sub
 
     Private Sub txtShopKey_Validated(sender As Object, e As EventArgs) Handles txtShopKey.Validated
-        currentEntity.ShopKey = txtShopKey.Text
+        currentEntity.ShopKey = txtShopKey.Text.Trim
     End Sub
 
     Private Sub cbExciseInCOGS_CheckedChanged(sender As Object, e As EventArgs) Handles cbExciseInCOGS.CheckedChanged

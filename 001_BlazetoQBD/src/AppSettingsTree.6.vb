@@ -414,6 +414,7 @@ Partial Public Class AppSettingsTree
                             End If
                         End If
                     Catch ex As Exception
+                        MessageBox.Show("Error reading the open QuickBooks file:" & vbLf & vbLf & ex.Message, "File Open Error", MessageBoxButtons.OK)
                     End Try
                 Else
                     UpdateDeskTopScreenFields()
@@ -421,10 +422,12 @@ Partial Public Class AppSettingsTree
                 End If
             End If
         Catch ex As Exception
-            ' Only these two messages get a prompt to open QuickBooks; any other failure ends
-            ' silently with the connection closed.
+            ' Only these two messages get a prompt to open QuickBooks; any other failure shows its
+            ' own message. The connection is closed either way.
             If (((ex.Message.ToUpper.Contains("COULD NOT START QUICKBOOKS") Or ex.Message.ToUpper.Contains("QUICKBOOKS COMPANY DATA FILE IS NOT OPEN")))) Then
                 MessageBox.Show("The QuickBooks file you want to add must be open." + vbLf + vbLf + "Please open QuickBooks as Admin and try again", "File Open Error", MessageBoxButtons.OK)
+            Else
+                MessageBox.Show("Error connecting to QuickBooks:" & vbLf & vbLf & ex.Message, "File Open Error", MessageBoxButtons.OK)
             End If
         Finally
             If qbconn IsNot Nothing Then qbconn.Close()

@@ -104,9 +104,9 @@ Partial Public Class AppSettingsTree
         Dim s = myItem.GetItemText(myRow)
 
         e.DrawBackground()
-        Dim atomicColor As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(e.ForeColor)
-
-        e.Graphics.DrawString(s, e.Font, atomicColor, e.Bounds)
+        Using atomicColor As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(e.ForeColor)
+            e.Graphics.DrawString(s, e.Font, atomicColor, e.Bounds)
+        End Using
         ' Each drawn item's full text shows as a tooltip for 2000 ms, so names cut off by the
         ' combo width can still be read.
         ToolTip1.Show(s, myItem, 2000)
@@ -133,6 +133,7 @@ Partial Public Class AppSettingsTree
         ' afterwards.
         products.LoadSettings(Me)
         products.ShowDialog()
+        products.Dispose()
 
         lnkMapProducts.LinkVisited = True
     End Sub

@@ -76,8 +76,9 @@ Public Class GenerateProductMap
                             Next
                         Else
                             MessageBox.Show("Blaze Product Categories Not setup")
-                            ' Returns without saving this entity and without closing the form or
-                            ' this connection. Entities handled earlier were already saved.
+                            ' Returns without saving this entity and without closing the form; the
+                            ' connection is closed. Entities handled earlier were already saved.
+                            AppMethodHelper.qbconn.Close()
                             Exit Sub
                         End If
 

@@ -158,8 +158,8 @@ Partial Public Class Main
 
         Dim frmDeleteTrx As New DeleteTransactions
 
-        ' Settings are loaded before the dialog is shown. Any exception from the dialog is
-        ' swallowed, so ResetForm below always runs.
+        ' Settings are loaded before the dialog is shown. An exception from the dialog is shown,
+        ' and ResetForm below always runs.
         frmDeleteTrx.LoadSettings()
 
         lblStatus.Text = ""
@@ -168,8 +168,9 @@ Partial Public Class Main
         Try
             frmDeleteTrx.ShowDialog()
         Catch ex As Exception
-            Dim exception As Integer = 1
+            MessageBox.Show("Error deleting transactions:" & vbLf & vbLf & ex.Message, "Delete Transactions", MessageBoxButtons.OK)
         End Try
+        frmDeleteTrx.Dispose()
 
         ResetForm()
 
@@ -252,6 +253,7 @@ Partial Public Class Main
             ' The previous connection is closed before this one opens. If the new one fails,
             ' ActiveQBFileAndPath stays empty, so the next call tries again instead of matching a
             ' stale path.
+            If qbconn IsNot Nothing Then qbconn.Close()
             qbconn = New QBSDKHelperV2.QBSDKHelper.QBConnection()
             connInfo.UseCurrentOpenQBFile = useCurrentOpenQBFile
             connInfo.QbFileAndPath = qbFullFileName

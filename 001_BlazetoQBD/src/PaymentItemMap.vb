@@ -84,7 +84,7 @@ Public Class PaymentItemMap
                         End If
                     End If
 
-                    If transactions.values.Count = 100 Then 'get more transactions
+                    If Not transactions Is Nothing AndAlso transactions.values.Count = 100 Then 'get more transactions
                         offsetCnt += 100
                     Else
                         moreTrans = False
@@ -199,33 +199,24 @@ Public Class PaymentItemMap
             ' "<Not Selected>" entry.
             If Not String.IsNullOrEmpty(parentAppSettings.cmbEntityQBFile.SelectedValue) Then _
                 parentAppSettings.qbPaymentItemList = AppMethodHelper.GetItemPaymentList(QBSDKHelper.ActiveStatus.ActiveOnly)
-            ' With exactly one item, it is neither sorted nor given a "<Not Selected>" entry, so
-            ' that item is the only choice. Validation then never sees "<Not Selected>" in that
-            ' column.
-            If Not parentAppSettings.qbPaymentItemList.Count = 1 Then
-                parentAppSettings.qbPaymentItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
-                parentAppSettings.qbPaymentItemList.Insert(0, qbItemPayment)
-            End If
+            parentAppSettings.qbPaymentItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
+            parentAppSettings.qbPaymentItemList.Insert(0, qbItemPayment)
         End If
 
         If parentAppSettings.qbPaymentOffsetItemList Is Nothing Then parentAppSettings.qbPaymentOffsetItemList = New List(Of QBSDKHelper.ItemOtherCharge)
         If parentAppSettings.qbPaymentOffsetItemList.Count = 0 Then
             If Not String.IsNullOrEmpty(parentAppSettings.cmbEntityQBFile.SelectedValue) Then _
                 parentAppSettings.qbPaymentOffsetItemList = AppMethodHelper.GetItemOtherChargeList(QBSDKHelper.ActiveStatus.ActiveOnly)
-            If Not parentAppSettings.qbPaymentOffsetItemList.Count = 1 Then
-                parentAppSettings.qbPaymentOffsetItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
-                parentAppSettings.qbPaymentOffsetItemList.Insert(0, qbOtherChargeItem)
-            End If
+            parentAppSettings.qbPaymentOffsetItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
+            parentAppSettings.qbPaymentOffsetItemList.Insert(0, qbOtherChargeItem)
         End If
 
         If parentAppSettings.qbRefundItemList Is Nothing Then parentAppSettings.qbRefundItemList = New List(Of QBSDKHelper.ItemPayment)
         If parentAppSettings.qbRefundItemList.Count = 0 Then
             If Not String.IsNullOrEmpty(parentAppSettings.cmbEntityQBFile.SelectedValue) Then _
                 parentAppSettings.qbRefundItemList = AppMethodHelper.GetItemPaymentList(QBSDKHelper.ActiveStatus.ActiveOnly)
-            If Not parentAppSettings.qbRefundItemList.Count = 1 Then
-                parentAppSettings.qbRefundItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
-                parentAppSettings.qbRefundItemList.Insert(0, qbRefundItem)
-            End If
+            parentAppSettings.qbRefundItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
+            parentAppSettings.qbRefundItemList.Insert(0, qbRefundItem)
         End If
 
         blazePaymentItemXRefList = New List(Of AppClassHelper.PaymentXref)
@@ -342,13 +333,15 @@ Public Class PaymentItemMap
     End Sub
 
     ''' <summary>
-    ''' Gives only the payment column of a newly entered row the empty ListID, so it shows "&lt;Not
-    ''' Selected&gt;". The offset and refund cells stay unset.
+    ''' Gives the three item columns of a newly entered row the empty ListID, so they show "&lt;Not
+    ''' Selected&gt;".
     ''' </summary>
     Private Sub dgvPaymentItemMap_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles dgvPaymentItemMap.RowEnter
         If Not initializing Then
             If dgvPaymentItemMap.Rows(e.RowIndex).IsNewRow Then
                 dgvPaymentItemMap.Rows(e.RowIndex).Cells(qbPaymentItemIdx).Value = ""
+                dgvPaymentItemMap.Rows(e.RowIndex).Cells(qbOffsetItemIdx).Value = ""
+                dgvPaymentItemMap.Rows(e.RowIndex).Cells(qbRefundItemIdx).Value = ""
             End If
         End If
     End Sub

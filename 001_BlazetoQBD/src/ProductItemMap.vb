@@ -92,7 +92,7 @@ Public Class ProductItemMap
             For Each row As DataGridViewRow In dgvProductMap.Rows
                 If Not row.IsNewRow Then
                     Dim pr As New AppClassHelper.ProductXref
-                    pr.BlazeValue = row.Cells(BlazeProductIdx).Value.ToString.Trim
+                    pr.BlazeValue = If(row.Cells(BlazeProductIdx).Value, "").ToString.Trim
                     pr.QbInventoryAssetListID = row.Cells(qbInventoryAssetIdx).Value.ToString
                     pr.QbCostOfGoodsSoldListID = row.Cells(qbCostOfGoodsSoldIdx).Value.ToString
                     newList.Add(pr)
@@ -125,18 +125,13 @@ Public Class ProductItemMap
         Dim qbSublevel As New QBSDKHelperV2.QBSDKHelper.Account
         qbSublevel.ListID = ""
         qbSublevel.FullName = "<Not Selected>"
-        ' A list with exactly one account is left as it is and gets no "<Not Selected>" entry. The
-        ' entry is inserted after sorting so it stays first. This changes the list held by the
+        ' The entry is inserted after sorting so it stays first. This changes the list held by the
         ' settings object, not a copy.
-        If parentAppSettings.qbInvAdjustInvAssetAccountList.Count <> 1 Then
-            parentAppSettings.qbInvAdjustInvAssetAccountList.Sort(Function(x As QBSDKHelperV2.QBSDKHelper.Account, y As QBSDKHelperV2.QBSDKHelper.Account) x.FullName.CompareTo(y.FullName))
-            parentAppSettings.qbInvAdjustInvAssetAccountList.Insert(0, qbSublevel)
-        End If
+        parentAppSettings.qbInvAdjustInvAssetAccountList.Sort(Function(x As QBSDKHelperV2.QBSDKHelper.Account, y As QBSDKHelperV2.QBSDKHelper.Account) x.FullName.CompareTo(y.FullName))
+        parentAppSettings.qbInvAdjustInvAssetAccountList.Insert(0, qbSublevel)
 
-        If parentAppSettings.qbInvAdjustCOGSAccountList.Count <> 1 Then
-            parentAppSettings.qbInvAdjustCOGSAccountList.Sort(Function(x As QBSDKHelperV2.QBSDKHelper.Account, y As QBSDKHelperV2.QBSDKHelper.Account) x.FullName.CompareTo(y.FullName))
-            parentAppSettings.qbInvAdjustCOGSAccountList.Insert(0, qbSublevel)
-        End If
+        parentAppSettings.qbInvAdjustCOGSAccountList.Sort(Function(x As QBSDKHelperV2.QBSDKHelper.Account, y As QBSDKHelperV2.QBSDKHelper.Account) x.FullName.CompareTo(y.FullName))
+        parentAppSettings.qbInvAdjustCOGSAccountList.Insert(0, qbSublevel)
 
         BlazeProductXRefList = New List(Of AppClassHelper.ProductXref)
         dgvProductMap.AllowUserToDeleteRows = True
@@ -219,7 +214,7 @@ Public Class ProductItemMap
     Private Sub dgvProductMap_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
         If TypeOf e.Control Is ComboBox Then
             Dim cb As ComboBox = TryCast(e.Control, ComboBox)
-            If cb IsNot Nothing Then e.CellStyle.Font = New Drawing.Font(Control.DefaultFont, FontStyle.Regular)
+            If cb IsNot Nothing Then e.CellStyle.Font = Control.DefaultFont
 
             ' Owner drawing lets Cb_DrawItem draw the item text and show a tooltip for the
             ' highlighted item.
@@ -349,7 +344,7 @@ Public Class ProductItemMap
             For Each row As DataGridViewRow In dgvProductMap.Rows
                 If Not row.IsNewRow Then
                     Dim pr As New AppClassHelper.ProductXref
-                    pr.BlazeValue = row.Cells(BlazeProductIdx).Value.ToString.Trim
+                    pr.BlazeValue = If(row.Cells(BlazeProductIdx).Value, "").ToString.Trim
                     pr.QbInventoryAssetListID = row.Cells(qbInventoryAssetIdx).Value.ToString
                     pr.QbCostOfGoodsSoldListID = row.Cells(qbCostOfGoodsSoldIdx).Value.ToString
                     newList.Add(pr)

@@ -164,12 +164,10 @@ Public Class TaxItemMap
                 parentAppSettings.qbSalesTaxItemList = AppMethodHelper.GetItemOtherChargeList(QBSDKHelperV2.QBSDKHelper.ActiveStatus.ActiveOnly)
             End If
             ' With no items, the blank entry is still inserted, leaving a list of just "<Not
-            ' Selected>". A list of exactly one item is left unsorted and gets no blank entry.
-            If parentAppSettings.qbSalesTaxItemList.Count <> 1 Then
-                parentAppSettings.qbSalesTaxItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
-                'QB Driver fix
-                parentAppSettings.qbSalesTaxItemList.Insert(0, blankTaxItem)
-            End If
+            ' Selected>".
+            parentAppSettings.qbSalesTaxItemList.Sort(Function(x, y) x.Name.CompareTo(y.Name))
+            'QB Driver fix
+            parentAppSettings.qbSalesTaxItemList.Insert(0, blankTaxItem)
         End If
 
         'Every time we entry the form from the menu it will re-initialize
@@ -322,18 +320,18 @@ Public Class TaxItemMap
                 If gridRow.Cells(qbTaxItemIdx).Value IsNot Nothing Then 'the first time determines a blank cell is null on entry
                     qbItemValue = gridRow.Cells(qbTaxItemIdx).Value.ToString.Trim.ToUpper
                 End If
-                ' A blank QB item only flags a warning. Either blank stops the scan, so rows after
-                ' it are not checked for blanks or duplicates.
+                ' A blank QB item only flags a warning and the scan goes on. A blank tax name stops
+                ' it.
                 If String.IsNullOrEmpty(dataFieldValue) Or String.IsNullOrEmpty(qbItemValue) Then
                     If String.IsNullOrEmpty(dataFieldValue) Then
                         MessageBox.Show("The blaze Tax Item cannot be blank")
                         dgvTaxItemMap.CurrentCell = dgvTaxItemMap.Rows(rowIdx).Cells(blazeTaxItemIdx)
                         dgvTaxItemMap.BeginEdit(True)
                         validGrid = False
+                        Exit For
                     Else
                         QBItemEntered = False
                     End If
-                    Exit For
                 End If
                 'duplicated Entry
                 Dim loopIdx As Integer = 0
