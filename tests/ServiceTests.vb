@@ -17,7 +17,7 @@ Public Class ServiceStandIn
         For Each source In Directory.GetFiles(Path.Combine(RepoRoot, "stubs", "data", "service"), "*.json")
             File.Copy(source, Path.Combine(DataFolder, Path.GetFileName(source)))
         Next
-        ' The check-ins and the refused calls leave their responses open, each holding one of the
+        ' The refused calls leave their responses open, each holding one of the
         ' connections allowed to a host (2 by default).
         ServicePointManager.DefaultConnectionLimit = 100
         service = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ServiceStandIn.exe") & """ 52779 """ & DataFolder & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})

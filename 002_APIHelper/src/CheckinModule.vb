@@ -104,6 +104,7 @@ Public Module CheckinModule
                     Else
                         checkInSuccessful = False
                     End If
+                    httpResponse.Close()
                     Exit Do
                 Else
                     Threading.Thread.Sleep(1500)
@@ -179,6 +180,7 @@ Public Module CheckinModule
                     Else
                         checkInSuccessful = False
                     End If
+                    httpResponse.Close()
                     Exit Do
                 Else
                     Threading.Thread.Sleep(1500)
@@ -406,8 +408,8 @@ Public Module CheckinModule
                         ' deserializing, e.g. Code = 200 and Message = "OK". Any Code or Message
                         ' in the response body is discarded.
                         activityResponse = JsonConvert.DeserializeObject(Of CheckinClass.ZALROVIOActivityResponse)(myJObject.ToString)
-                        activityResponse.Code = httpResponse.StatusCode
-                        activityResponse.Message = httpResponse.StatusCode.ToString()
+                        activityResponse.Code = responseStatusCode
+                        activityResponse.Message = responseStatusCode.ToString()
                     Else
                         ' This branch is reached only after the fourth non-200 success response.
                         ' The body is not read; only the status is recorded.
@@ -495,8 +497,8 @@ Public Module CheckinModule
                         ' Code and Message are replaced by the HTTP status just below, so values
                         ' for them in the body do not survive.
                         activityResponse = JsonConvert.DeserializeObject(Of CheckinClass.ZALROVIOActivityResponse)(myJObject.ToString)
-                        activityResponse.Code = httpResponse.StatusCode
-                        activityResponse.Message = httpResponse.StatusCode.ToString()
+                        activityResponse.Code = responseStatusCode
+                        activityResponse.Message = responseStatusCode.ToString()
                     Else
                         activityResponse.Code = httpResponse.StatusCode
                         activityResponse.Message = httpResponse.StatusCode.ToString()
@@ -1020,6 +1022,7 @@ Public Module CheckinModule
                     Else
                         checkInSuccessful = False
                     End If
+                    httpResponse.Close()
                     Exit Do
                 Else
                     Threading.Thread.Sleep(1500)
