@@ -147,7 +147,7 @@ Public Class MeadowTests
         Assert.Equal({502, 503, 504}, meadow.GetCustomers(#12/14/2026#, numDays:=2).Select(Function(c) c.id))
         Assert.Equal("Hart", meadow.GetCustomerById("504").lastName)
         Assert.Equal(0, meadow.GetCustomerById("999").id)
-        Assert.Empty(New MeadowAPI("wrong-client-key", False, "http://localhost:52779/").GetCustomers(#12/15/2026#, #12/10/2026#))
+        Assert.Throws(Of Exception)(Function() New MeadowAPI("wrong-client-key", False, "http://localhost:52779/").GetCustomers(#12/15/2026#, #12/10/2026#))
     End Sub
 
     <Fact>

@@ -171,8 +171,8 @@ Public Class MeadowAPI
 
     ''' <summary>
     ''' Returns customers whose joinedAt date falls between endDate and startDate, both inclusive.
-    ''' startDate is the later bound and endDate the earlier one. Failures are swallowed, so an
-    ''' error and a quiet period both return an empty list.
+    ''' startDate is the later bound and endDate the earlier one. A failed request throws, so an
+    ''' error is not taken for a quiet period.
     ''' </summary>
     Public Function GetCustomers(Optional ByVal startDate? As Date = Nothing, Optional ByVal endDate? As Date = Nothing, Optional ByVal numDays As Integer = 0) As List(Of MeadowAPI.Customers.Customer)
         Dim responseDataCustomer As New Customers.CustomersRoot
@@ -279,9 +279,10 @@ Public Class MeadowAPI
 
 
         Catch ex As Exception
-            ' Unlike the other list methods, this one does not rethrow. The caller cannot tell a
-            ' failed request from an empty range.
+            ' Like the other list methods, a failed request is rethrown, so the caller can tell it
+            ' from an empty range.
             lstCustomers = New List(Of Customers.Customer)
+            Throw New Exception("Error retriving Meadow Customers", ex)
         End Try
 
         Return lstCustomers
