@@ -209,7 +209,7 @@ Public Class SettingsTests
         frm.cmbSubtotalItem.SelectedValue = "80000060-1700000000"
         frm.cmbCardFeesItem.SelectedValue = "80000045-1700000000"
         frm.cmbDeliveryFeesItem.SelectedValue = "80000046-1700000000"
-        frm.cmbTotalSalesOffestItem.SelectedValue = "80000040-1700000000"
+        frm.cmbTotalSalesOffsetItem.SelectedValue = "80000040-1700000000"
         frm.cmbBillAPAccount.SelectedValue = "80000006-1700000000"
         frm.cmbBillExciseCOGSAccount.SelectedValue = "8000000C-1700000000"
         frm.cmbBillDate.SelectedItem = "Create Date"

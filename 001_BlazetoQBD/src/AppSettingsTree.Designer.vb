@@ -25,7 +25,7 @@ Partial Class AppSettingsTree
         Me.lblMedicalGroupBy = New System.Windows.Forms.Label()
         Me.lblBillOverrideAccount = New System.Windows.Forms.Label()
         Me.cmbGroupAdultMedicalBy = New System.Windows.Forms.ComboBox()
-        Me.lbAdultMedical = New System.Windows.Forms.Label()
+        Me.lblAdultMedical = New System.Windows.Forms.Label()
         Me.cbBreakoutAdultMedical = New System.Windows.Forms.CheckBox()
         Me.btnAPITest = New System.Windows.Forms.Button()
         Me.lblShopKey = New System.Windows.Forms.Label()
@@ -64,7 +64,7 @@ Partial Class AppSettingsTree
         Me.lblReturnItem = New System.Windows.Forms.Label()
         Me.lblShowReturns = New System.Windows.Forms.Label()
         Me.cbShowReturn = New System.Windows.Forms.CheckBox()
-        Me.cmbTotalSalesOffestItem = New System.Windows.Forms.ComboBox()
+        Me.cmbTotalSalesOffsetItem = New System.Windows.Forms.ComboBox()
         Me.lblTotalSalesOffsetItem = New System.Windows.Forms.Label()
         Me.cmbSubtotalItem = New System.Windows.Forms.ComboBox()
         Me.lblSubtotalItem = New System.Windows.Forms.Label()
@@ -94,7 +94,7 @@ Partial Class AppSettingsTree
         Me.lblDropLastProcessed = New System.Windows.Forms.Label()
         Me.dtDropLastProcessed = New System.Windows.Forms.DateTimePicker()
         Me.tcEntityInvAdjust = New System.Windows.Forms.TabPage()
-        Me.cbInvAdjust = New System.Windows.Forms.GroupBox()
+        Me.gbInvAdjust = New System.Windows.Forms.GroupBox()
         Me.cmbInvAdjustCOGSAccount = New System.Windows.Forms.ComboBox()
         Me.lblInvAdjustCOGSAccount = New System.Windows.Forms.Label()
         Me.cmbInvAdjustInvAssetAccount = New System.Windows.Forms.ComboBox()
@@ -171,7 +171,7 @@ Partial Class AppSettingsTree
         Me.gbCashDrop.SuspendLayout()
         CType(Me.dgvDropXref, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.tcEntityInvAdjust.SuspendLayout()
-        Me.cbInvAdjust.SuspendLayout()
+        Me.gbInvAdjust.SuspendLayout()
         CType(Me.dgvInvAdjustXref, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.panSharedFolder.SuspendLayout()
         Me.PanQBFiles.SuspendLayout()
@@ -232,7 +232,7 @@ Partial Class AppSettingsTree
         Me.panEntity.Controls.Add(Me.lblMedicalGroupBy)
         Me.panEntity.Controls.Add(Me.lblBillOverrideAccount)
         Me.panEntity.Controls.Add(Me.cmbGroupAdultMedicalBy)
-        Me.panEntity.Controls.Add(Me.lbAdultMedical)
+        Me.panEntity.Controls.Add(Me.lblAdultMedical)
         Me.panEntity.Controls.Add(Me.cbBreakoutAdultMedical)
         Me.panEntity.Controls.Add(Me.btnAPITest)
         Me.panEntity.Controls.Add(Me.lblShopKey)
@@ -368,14 +368,14 @@ Partial Class AppSettingsTree
         Me.cmbGroupAdultMedicalBy.TabIndex = 1022
         Me.cmbGroupAdultMedicalBy.Visible = False
         '
-        'lbAdultMedical
+        'lblAdultMedical
         '
-        Me.lbAdultMedical.AutoSize = True
-        Me.lbAdultMedical.Location = New System.Drawing.Point(173, 132)
-        Me.lbAdultMedical.Name = "lbAdultMedical"
-        Me.lbAdultMedical.Size = New System.Drawing.Size(138, 15)
-        Me.lbAdultMedical.TabIndex = 1017
-        Me.lbAdultMedical.Text = "Breakout Adult\Medical"
+        Me.lblAdultMedical.AutoSize = True
+        Me.lblAdultMedical.Location = New System.Drawing.Point(173, 132)
+        Me.lblAdultMedical.Name = "lblAdultMedical"
+        Me.lblAdultMedical.Size = New System.Drawing.Size(138, 15)
+        Me.lblAdultMedical.TabIndex = 1017
+        Me.lblAdultMedical.Text = "Breakout Adult\Medical"
         '
         'cbBreakoutAdultMedical
         '
@@ -544,7 +544,7 @@ Partial Class AppSettingsTree
         Me.gbSalesReceipts.Controls.Add(Me.lblReturnItem)
         Me.gbSalesReceipts.Controls.Add(Me.lblShowReturns)
         Me.gbSalesReceipts.Controls.Add(Me.cbShowReturn)
-        Me.gbSalesReceipts.Controls.Add(Me.cmbTotalSalesOffestItem)
+        Me.gbSalesReceipts.Controls.Add(Me.cmbTotalSalesOffsetItem)
         Me.gbSalesReceipts.Controls.Add(Me.lblTotalSalesOffsetItem)
         Me.gbSalesReceipts.Controls.Add(Me.cmbSubtotalItem)
         Me.gbSalesReceipts.Controls.Add(Me.lblSubtotalItem)
@@ -781,14 +781,14 @@ Partial Class AppSettingsTree
         Me.cbShowReturn.TabIndex = 175
         Me.cbShowReturn.UseVisualStyleBackColor = True
         '
-        'cmbTotalSalesOffestItem
+        'cmbTotalSalesOffsetItem
         '
-        Me.cmbTotalSalesOffestItem.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawFixed
-        Me.cmbTotalSalesOffestItem.FormattingEnabled = True
-        Me.cmbTotalSalesOffestItem.Location = New System.Drawing.Point(422, 114)
-        Me.cmbTotalSalesOffestItem.Name = "cmbTotalSalesOffestItem"
-        Me.cmbTotalSalesOffestItem.Size = New System.Drawing.Size(165, 24)
-        Me.cmbTotalSalesOffestItem.TabIndex = 160
+        Me.cmbTotalSalesOffsetItem.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawFixed
+        Me.cmbTotalSalesOffsetItem.FormattingEnabled = True
+        Me.cmbTotalSalesOffsetItem.Location = New System.Drawing.Point(422, 114)
+        Me.cmbTotalSalesOffsetItem.Name = "cmbTotalSalesOffsetItem"
+        Me.cmbTotalSalesOffsetItem.Size = New System.Drawing.Size(165, 24)
+        Me.cmbTotalSalesOffsetItem.TabIndex = 160
         '
         'lblTotalSalesOffsetItem
         '
@@ -1089,7 +1089,7 @@ Partial Class AppSettingsTree
         '
         'tcEntityInvAdjust
         '
-        Me.tcEntityInvAdjust.Controls.Add(Me.cbInvAdjust)
+        Me.tcEntityInvAdjust.Controls.Add(Me.gbInvAdjust)
         Me.tcEntityInvAdjust.Location = New System.Drawing.Point(4, 22)
         Me.tcEntityInvAdjust.Name = "tcEntityInvAdjust"
         Me.tcEntityInvAdjust.Size = New System.Drawing.Size(602, 299)
@@ -1097,26 +1097,26 @@ Partial Class AppSettingsTree
         Me.tcEntityInvAdjust.Text = "Inv Adjust"
         Me.tcEntityInvAdjust.UseVisualStyleBackColor = True
         '
-        'cbInvAdjust
+        'gbInvAdjust
         '
-        Me.cbInvAdjust.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.gbInvAdjust.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.cbInvAdjust.Controls.Add(Me.cmbInvAdjustCOGSAccount)
-        Me.cbInvAdjust.Controls.Add(Me.lblInvAdjustCOGSAccount)
-        Me.cbInvAdjust.Controls.Add(Me.cmbInvAdjustInvAssetAccount)
-        Me.cbInvAdjust.Controls.Add(Me.lblInvAdjustInvAssetAccount)
-        Me.cbInvAdjust.Controls.Add(Me.lblInvAdjustXref)
-        Me.cbInvAdjust.Controls.Add(Me.dgvInvAdjustXref)
-        Me.cbInvAdjust.Controls.Add(Me.lblInvAdjustProcessed)
-        Me.cbInvAdjust.Controls.Add(Me.dtInvAdjustProcessed)
-        Me.cbInvAdjust.ForeColor = System.Drawing.SystemColors.HotTrack
-        Me.cbInvAdjust.Location = New System.Drawing.Point(6, 6)
-        Me.cbInvAdjust.Name = "cbInvAdjust"
-        Me.cbInvAdjust.Size = New System.Drawing.Size(593, 392)
-        Me.cbInvAdjust.TabIndex = 228
-        Me.cbInvAdjust.TabStop = False
-        Me.cbInvAdjust.Text = "Inventory Adjustments"
+        Me.gbInvAdjust.Controls.Add(Me.cmbInvAdjustCOGSAccount)
+        Me.gbInvAdjust.Controls.Add(Me.lblInvAdjustCOGSAccount)
+        Me.gbInvAdjust.Controls.Add(Me.cmbInvAdjustInvAssetAccount)
+        Me.gbInvAdjust.Controls.Add(Me.lblInvAdjustInvAssetAccount)
+        Me.gbInvAdjust.Controls.Add(Me.lblInvAdjustXref)
+        Me.gbInvAdjust.Controls.Add(Me.dgvInvAdjustXref)
+        Me.gbInvAdjust.Controls.Add(Me.lblInvAdjustProcessed)
+        Me.gbInvAdjust.Controls.Add(Me.dtInvAdjustProcessed)
+        Me.gbInvAdjust.ForeColor = System.Drawing.SystemColors.HotTrack
+        Me.gbInvAdjust.Location = New System.Drawing.Point(6, 6)
+        Me.gbInvAdjust.Name = "gbInvAdjust"
+        Me.gbInvAdjust.Size = New System.Drawing.Size(593, 392)
+        Me.gbInvAdjust.TabIndex = 228
+        Me.gbInvAdjust.TabStop = False
+        Me.gbInvAdjust.Text = "Inventory Adjustments"
         '
         'cmbInvAdjustCOGSAccount
         '
@@ -1749,8 +1749,8 @@ Partial Class AppSettingsTree
         Me.gbCashDrop.PerformLayout()
         CType(Me.dgvDropXref, System.ComponentModel.ISupportInitialize).EndInit()
         Me.tcEntityInvAdjust.ResumeLayout(False)
-        Me.cbInvAdjust.ResumeLayout(False)
-        Me.cbInvAdjust.PerformLayout()
+        Me.gbInvAdjust.ResumeLayout(False)
+        Me.gbInvAdjust.PerformLayout()
         CType(Me.dgvInvAdjustXref, System.ComponentModel.ISupportInitialize).EndInit()
         Me.panSharedFolder.ResumeLayout(False)
         Me.panSharedFolder.PerformLayout()

@@ -96,8 +96,8 @@ Partial Public Class AppSettingsTree
         If cmbAdjustmentItem.Items.Count > 0 Then
             cmbAdjustmentItem.SelectedIndex = 0
         End If
-        If cmbTotalSalesOffestItem.Items.Count > 0 Then
-            cmbTotalSalesOffestItem.SelectedIndex = 0
+        If cmbTotalSalesOffsetItem.Items.Count > 0 Then
+            cmbTotalSalesOffsetItem.SelectedIndex = 0
         End If
         If cmbDiscountItem.Items.Count > 0 Then
             cmbDiscountItem.SelectedIndex = 0
@@ -249,7 +249,7 @@ Partial Public Class AppSettingsTree
             .QbDeliveryFeesItemID = cmbDeliveryFeesItem.SelectedValue
             .QbCreditItemID = cmbCreditItem.SelectedValue
             .QbAdjustmentItemID = cmbAdjustmentItem.SelectedValue
-            .QBTotalSalesOffsetItemID = cmbTotalSalesOffestItem.SelectedValue
+            .QBTotalSalesOffsetItemID = cmbTotalSalesOffsetItem.SelectedValue
             .QbAdjItemID = cmbAdjItem.SelectedValue
             .QbTipsItemID = cmbTipsItem.SelectedValue
             .QbDeliveryDiscountItemID = cmbDeliveryDiscountItem.SelectedValue

@@ -238,7 +238,7 @@ Partial Public Class AppSettingsTree
                         '        corresponding option is checked.
                         If Not blazeQuery.Single.QbCreditItemID Is Nothing Then cmbCreditItem.SelectedValue = blazeQuery.Single.QbCreditItemID
                         If Not blazeQuery.Single.QbAdjustmentItemID Is Nothing Then cmbAdjustmentItem.SelectedValue = blazeQuery.Single.QbAdjustmentItemID
-                        If Not blazeQuery.Single.QBTotalSalesOffsetItemID Is Nothing Then cmbTotalSalesOffestItem.SelectedValue = blazeQuery.Single.QBTotalSalesOffsetItemID
+                        If Not blazeQuery.Single.QBTotalSalesOffsetItemID Is Nothing Then cmbTotalSalesOffsetItem.SelectedValue = blazeQuery.Single.QBTotalSalesOffsetItemID
                         If Not blazeQuery.Single.QbAdjItemID Is Nothing Then cmbAdjItem.SelectedValue = blazeQuery.Single.QbAdjItemID
                         If Not blazeQuery.Single.QbTipsItemID Is Nothing Then cmbTipsItem.SelectedValue = blazeQuery.Single.QbTipsItemID
                         If Not blazeQuery.Single.QbDeliveryDiscountItemID Is Nothing Then cmbDeliveryDiscountItem.SelectedValue = blazeQuery.Single.QbDeliveryDiscountItemID

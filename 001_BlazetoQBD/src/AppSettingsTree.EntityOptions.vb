@@ -91,7 +91,7 @@ Partial Public Class AppSettingsTree
         cmbBillOverrideAccount.DrawItem, cmbBillAPAccount.DrawItem,
         cmbInvAdjustCOGSAccount.DrawItem, cmbInvAdjustInvAssetAccount.DrawItem,
          cmbReturnItem.DrawItem, cmbDropClearingAccount.DrawItem, cmbSalesRecCustomer.DrawItem,
-        cmbSubtotalItem.DrawItem, cmbTotalSalesOffestItem.DrawItem, cmbBillFeesAccount.DrawItem
+        cmbSubtotalItem.DrawItem, cmbTotalSalesOffsetItem.DrawItem, cmbBillFeesAccount.DrawItem
 
         ' DrawItem can be raised with Index -1 when there is no item to draw, and Items(-1) would
         ' throw.
@@ -119,7 +119,7 @@ Partial Public Class AppSettingsTree
          cmbBillOverrideAccount.DropDownClosed, cmbBillAPAccount.DropDownClosed,
             cmbInvAdjustCOGSAccount.DropDownClosed, cmbInvAdjustInvAssetAccount.DropDownClosed,
               cmbReturnItem.DropDownClosed, cmbDropClearingAccount.DropDownClosed, cmbSalesRecCustomer.DropDownClosed,
-        cmbSubtotalItem.DropDownClosed, cmbTotalSalesOffestItem.DropDownClosed, cmbBillFeesAccount.DropDownClosed
+        cmbSubtotalItem.DropDownClosed, cmbTotalSalesOffsetItem.DropDownClosed, cmbBillFeesAccount.DropDownClosed
 
         Dim comboBox As System.Windows.Forms.ComboBox = TryCast(sender, System.Windows.Forms.ComboBox)
         ' Removes the tooltip left by DrawItem once the list closes.

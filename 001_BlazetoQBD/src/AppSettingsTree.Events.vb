@@ -90,8 +90,8 @@ Partial Public Class AppSettingsTree
         If Not initializing Then currentEntity.QbAdjustmentItemID = cmbAdjustmentItem.SelectedValue
     End Sub
 
-    Private Sub cmbSalesTaxOffestItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbTotalSalesOffestItem.SelectedIndexChanged
-        If Not initializing Then currentEntity.QBTotalSalesOffsetItemID = cmbTotalSalesOffestItem.SelectedValue
+    Private Sub cmbTotalSalesOffsetItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbTotalSalesOffsetItem.SelectedIndexChanged
+        If Not initializing Then currentEntity.QBTotalSalesOffsetItemID = cmbTotalSalesOffsetItem.SelectedValue
     End Sub
     Private Sub cmbAdjItem_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbAdjItem.SelectedIndexChanged
         If Not initializing Then currentEntity.QbAdjItemID = cmbAdjItem.SelectedValue
@@ -193,7 +193,7 @@ Partial Public Class AppSettingsTree
     Private Sub cmbBillAPAccount_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbBillAPAccount.SelectedIndexChanged
         If Not initializing Then currentEntity.QBBillAPAccountID = cmbBillAPAccount.SelectedValue
     End Sub
-    Private Sub cmbBillExciseCOGSAccount_SelectedIndexChanged_1(sender As Object, e As EventArgs) Handles cmbBillExciseCOGSAccount.SelectedIndexChanged
+    Private Sub cmbBillExciseCOGSAccount_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbBillExciseCOGSAccount.SelectedIndexChanged
         If Not initializing Then currentEntity.QBBillExciseCOGSAccountID = cmbBillExciseCOGSAccount.SelectedValue
     End Sub
 

@@ -124,7 +124,7 @@ Partial Public Class AppSettingsTree
         BindQBCombo(cmbDeliveryFeesItem, qbDeliveryFeesItemList)
         BindQBCombo(cmbCreditItem, qbCreditItemList)
         BindQBCombo(cmbAdjustmentItem, qbAdjustmentItemList)
-        BindQBCombo(cmbTotalSalesOffestItem, qbTotalSalesOffsetItemList)
+        BindQBCombo(cmbTotalSalesOffsetItem, qbTotalSalesOffsetItemList)
         BindQBCombo(cmbAdjItem, qbdAdjItemList)
         BindQBCombo(cmbTipsItem, qbTipsItemList)
         BindQBCombo(cmbDeliveryDiscountItem, qbDeliveryDiscountItemList)

@@ -46,7 +46,7 @@ Partial Class AppSettingsTree
     Friend WithEvents cmbDropClearingAccount As ComboBox
     Friend WithEvents lblDropClearingAccount As Label
     Friend WithEvents tcEntityInvAdjust As TabPage
-    Friend WithEvents cbInvAdjust As GroupBox
+    Friend WithEvents gbInvAdjust As GroupBox
     Friend WithEvents cmbInvAdjustCOGSAccount As ComboBox
     Friend WithEvents lblInvAdjustCOGSAccount As Label
     Friend WithEvents cmbInvAdjustInvAssetAccount As ComboBox

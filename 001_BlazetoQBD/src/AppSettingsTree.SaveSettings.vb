@@ -51,7 +51,7 @@ Partial Public Class AppSettingsTree
         End If
     End Sub
 
-    Private Sub BlazeToQBSettingsTree_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub AppSettingsTree_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         lblQBFileStatus.ForeColor = Color.Red
         lblQBFileStatus.Text = "Closing Connection to " & Path.GetFileName(ActiveQBFileAndPath)
         ' Forces the status text to paint before the connection close runs.
@@ -270,7 +270,7 @@ Partial Public Class AppSettingsTree
             errorMsg = UpdateErrorMessage(errorMsg, "QB Delivery Fees Item selection is required.")
         End If
 
-        If cmbTotalSalesOffestItem.SelectedIndex < 0 OrElse (cmbTotalSalesOffestItem.SelectedIndex = 0 And (cmbTotalSalesOffestItem.Items.Count > 1 Or cmbTotalSalesOffestItem.SelectedItem.Name = "<Not Selected>")) Then
+        If cmbTotalSalesOffsetItem.SelectedIndex < 0 OrElse (cmbTotalSalesOffsetItem.SelectedIndex = 0 And (cmbTotalSalesOffsetItem.Items.Count > 1 Or cmbTotalSalesOffsetItem.SelectedItem.Name = "<Not Selected>")) Then
             errorMsg = UpdateErrorMessage(errorMsg, "QB Sales Tax Offset Item selection is required.")
         End If
 

@@ -12,7 +12,7 @@ Partial Public Class AppSettingsTree
     Private components As System.ComponentModel.IContainer
 
     Friend WithEvents lblDiscountItem As System.Windows.Forms.Label
-    Friend WithEvents cmbTotalSalesOffestItem As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbTotalSalesOffsetItem As System.Windows.Forms.ComboBox
     Friend WithEvents lblTotalSalesOffsetItem As System.Windows.Forms.Label
     Friend WithEvents cmbSubtotalItem As System.Windows.Forms.ComboBox
     Friend WithEvents lblSubtotalItem As System.Windows.Forms.Label
@@ -20,10 +20,7 @@ Partial Public Class AppSettingsTree
     Friend WithEvents lblSalesRecCustomer As System.Windows.Forms.Label
     Friend WithEvents dtReceiptLastProcessed As System.Windows.Forms.DateTimePicker
     Friend WithEvents lblReceiptLastProcessed As System.Windows.Forms.Label
-    ''' <summary>
-    ''' lbAdultMedical is a Label, while lbQBFiles and lbEntity are ListBoxes.
-    ''' </summary>
-    Friend WithEvents lbAdultMedical As System.Windows.Forms.Label
+    Friend WithEvents lblAdultMedical As System.Windows.Forms.Label
     Friend WithEvents cbBreakoutAdultMedical As System.Windows.Forms.CheckBox
     Friend WithEvents cmbGroupAdultMedicalBy As System.Windows.Forms.ComboBox
     Friend WithEvents cmbGroupMedicalThirdParty As System.Windows.Forms.ComboBox

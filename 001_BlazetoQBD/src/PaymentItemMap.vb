@@ -28,7 +28,7 @@ Public Class PaymentItemMap
     ''' Collects the distinct payment options from the shop's transactions and adds a grid row for
     ''' each one not already listed. Existing rows and their selections are left untouched.
     ''' </summary>
-    Private Sub btnSelectSource_Click(sender As Object, e As EventArgs) Handles btnGetPaymentMethods.Click
+    Private Sub btnGetPaymentMethods_Click(sender As Object, e As EventArgs) Handles btnGetPaymentMethods.Click
         Dim errMsg As String = ""
         Dim offsetCnt As Integer = 0
         Dim moreTrans As Boolean = True
