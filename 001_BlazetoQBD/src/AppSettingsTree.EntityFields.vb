@@ -302,10 +302,10 @@ Partial Public Class AppSettingsTree
                 ' The grid's blank new-entry row is skipped. An empty cell gives an empty value.
                 For Each row As DataGridViewRow In dgvDropXref.Rows
                     If row.IsNewRow = False Then
-                        Dim blzUOM As New BlazeXref
-                        blzUOM.BlazeValue = If(row.Cells(BlazeCashDropToFromIdx).Value, "").ToString.Trim
-                        blzUOM.QBListID = If(row.Cells(qbCashDropAcctIdx).Value, "").ToString
-                        list.Add(blzUOM)
+                        Dim xref As New BlazeXref
+                        xref.BlazeValue = If(row.Cells(BlazeCashDropToFromIdx).Value, "").ToString.Trim
+                        xref.QBListID = If(row.Cells(qbCashDropAcctIdx).Value, "").ToString
+                        list.Add(xref)
                     End If
                 Next
                 ' This uses the same case-insensitive order as the comparison in
@@ -321,10 +321,10 @@ Partial Public Class AppSettingsTree
                 Dim list As New List(Of BlazeXref)
                 For Each row As DataGridViewRow In dgvInvAdjustXref.Rows
                     If row.IsNewRow = False Then
-                        Dim blzUOM As New BlazeXref
-                        blzUOM.BlazeValue = If(row.Cells(BlazeInvAdjustReasonIdx).Value, "").ToString.Trim
-                        blzUOM.QBListID = If(row.Cells(qbInvAdjustReasonAcctIdx).Value, "").ToString
-                        list.Add(blzUOM)
+                        Dim xref As New BlazeXref
+                        xref.BlazeValue = If(row.Cells(BlazeInvAdjustReasonIdx).Value, "").ToString.Trim
+                        xref.QBListID = If(row.Cells(qbInvAdjustReasonAcctIdx).Value, "").ToString
+                        list.Add(xref)
                     End If
                 Next
                 If list.Count > 1 Then

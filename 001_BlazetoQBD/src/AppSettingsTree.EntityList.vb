@@ -76,7 +76,6 @@ Partial Public Class AppSettingsTree
                         Me.IsShopKeyValid = blazeQuery.Single.ShopKeyValid
                     End If
 
-                    ' Add from here
                     If blazeQuery.Single.ExciseInCOGS Is Nothing Then
                         Me.cbExciseInCOGS.Checked = False
                     Else
@@ -170,8 +169,6 @@ Partial Public Class AppSettingsTree
                         Me.cbDetailSalesCOGS.Checked = blazeQuery.Single.DetailSalesCOGS
                     End If
 
-                    ' Add to here
-
                     If processingCashDrop Then
                         If blazeQuery.Single.DropLastProcessed = Nothing Then
                             Me.dtDropLastProcessed.Value = Me.dtDropLastProcessed.MinDate
@@ -227,15 +224,6 @@ Partial Public Class AppSettingsTree
                         If Not blazeQuery.Single.QbCardFeesItemID Is Nothing Then cmbCardFeesItem.SelectedValue = blazeQuery.Single.QbCardFeesItemID
                         If Not blazeQuery.Single.QbDeliveryFeesItemID Is Nothing Then cmbDeliveryFeesItem.SelectedValue = blazeQuery.Single.QbDeliveryFeesItemID
 
-                        ' Insert here with the following items:
-                        '   --> Adjustment ('QbCreditItemID'), 
-                        '   --> Adjustment ('QbAdjustmentItemID'),
-                        '   --> Total Sales Offset ('QBTotalSalesOffsetItemID'),
-                        '   --> Adj ('QbAdjItemID'),
-                        '   --> Tips ('QbTipsItemID'),
-                        '   --> Delivery Discount ('QbDeliveryDiscountItemID')
-                        ' NOTE:  Some items are optional (Discount, RoundUp and Returns) and will be selected only if the 
-                        '        corresponding option is checked.
                         If Not blazeQuery.Single.QbCreditItemID Is Nothing Then cmbCreditItem.SelectedValue = blazeQuery.Single.QbCreditItemID
                         If Not blazeQuery.Single.QbAdjustmentItemID Is Nothing Then cmbAdjustmentItem.SelectedValue = blazeQuery.Single.QbAdjustmentItemID
                         If Not blazeQuery.Single.QBTotalSalesOffsetItemID Is Nothing Then cmbTotalSalesOffsetItem.SelectedValue = blazeQuery.Single.QBTotalSalesOffsetItemID
@@ -281,24 +269,23 @@ Partial Public Class AppSettingsTree
                             ' cleared both inside the connected branch and again after it.
                             Me.initializing = True
                             If Not blazeQuery.Single.CashDropXref Is Nothing AndAlso blazeQuery.Single.CashDropXref.Count > 0 Then
-                                For Each CDX In blazeQuery.Single.CashDropXref
-                                    Dim entity = CDX
+                                For Each xref In blazeQuery.Single.CashDropXref
                                     ' Rows.Add returns the index of the new row, and that index is
                                     ' used for the cells below.
                                     Dim addedRowIdx As Integer = Me.dgvDropXref.Rows.Add
-                                    Me.dgvDropXref.Rows(addedRowIdx).Cells(BlazeCashDropToFromIdx).Value = entity.BlazeValue
+                                    Me.dgvDropXref.Rows(addedRowIdx).Cells(BlazeCashDropToFromIdx).Value = xref.BlazeValue
 
-                                    If String.IsNullOrEmpty(entity.QBListID) Then
+                                    If String.IsNullOrEmpty(xref.QBListID) Then
                                         Me.dgvDropXref.Rows(addedRowIdx).Cells(qbCashDropAcctIdx).Value = ""
                                     Else
-                                        Dim qbCashDropAction = From x In Me.qbCashDropAccountList
-                                                               Where x.ListID = entity.QBListID
+                                        Dim matchingAccounts = From x In Me.qbCashDropAccountList
+                                                               Where x.ListID = xref.QBListID
 
                                         ' A stored account is kept only if it matches exactly one
                                         ' account in the list loaded from the open file. A missing
                                         ' or duplicated match leaves the cell blank.
-                                        If qbCashDropAction.Count = 1 Then
-                                            Me.dgvDropXref.Rows(addedRowIdx).Cells(qbCashDropAcctIdx).Value = qbCashDropAction.Single.ListID
+                                        If matchingAccounts.Count = 1 Then
+                                            Me.dgvDropXref.Rows(addedRowIdx).Cells(qbCashDropAcctIdx).Value = matchingAccounts.Single.ListID
                                         Else
                                             Me.dgvDropXref.Rows(addedRowIdx).Cells(qbCashDropAcctIdx).Value = ""
                                         End If
@@ -314,20 +301,19 @@ Partial Public Class AppSettingsTree
 
                         If processingInvAdjustment Then
                             If Not blazeQuery.Single.InvAdjustXref Is Nothing AndAlso blazeQuery.Single.InvAdjustXref.Count > 0 Then
-                                For Each IAX In blazeQuery.Single.InvAdjustXref
+                                For Each xref In blazeQuery.Single.InvAdjustXref
 
-                                    Dim entity = IAX
                                     Dim addedRowIdx As Integer = Me.dgvInvAdjustXref.Rows.Add
-                                    Me.dgvInvAdjustXref.Rows(addedRowIdx).Cells(BlazeInvAdjustReasonIdx).Value = entity.BlazeValue
+                                    Me.dgvInvAdjustXref.Rows(addedRowIdx).Cells(BlazeInvAdjustReasonIdx).Value = xref.BlazeValue
 
-                                    If String.IsNullOrEmpty(entity.QBListID) Then
+                                    If String.IsNullOrEmpty(xref.QBListID) Then
                                         Me.dgvInvAdjustXref.Rows(addedRowIdx).Cells(qbInvAdjustReasonAcctIdx).Value = ""
                                     Else
-                                        Dim InvAdjustAction = From x In Me.qbInvAdjustAccountList
-                                                              Where x.ListID = entity.QBListID
+                                        Dim matchingAccounts = From x In Me.qbInvAdjustAccountList
+                                                               Where x.ListID = xref.QBListID
 
-                                        If InvAdjustAction.Count = 1 Then
-                                            Me.dgvInvAdjustXref.Rows(addedRowIdx).Cells(qbInvAdjustReasonAcctIdx).Value = InvAdjustAction.Single.ListID
+                                        If matchingAccounts.Count = 1 Then
+                                            Me.dgvInvAdjustXref.Rows(addedRowIdx).Cells(qbInvAdjustReasonAcctIdx).Value = matchingAccounts.Single.ListID
                                         Else
                                             Me.dgvInvAdjustXref.Rows(addedRowIdx).Cells(qbInvAdjustReasonAcctIdx).Value = ""
                                         End If
@@ -365,13 +351,13 @@ Partial Public Class AppSettingsTree
                     ' A stored record with no payment xrefs yields an empty list rather than
                     ' Nothing.
                     If Not blazeQuery.Single.PaymentItemXref Is Nothing Then
-                        For Each pX In blazeQuery.Single.PaymentItemXref
-                            Dim PI As New PaymentXref
-                            PI.BlazeValue = pX.BlazeValue
-                            PI.QBPaymentItemListID = pX.QBPaymentItemListID
-                            PI.QBPaymentOffsetListID = pX.QBPaymentOffsetListID
-                            PI.QbRefundItemListID = pX.QbRefundItemListID
-                            ls_PaymentXref.Add(PI)
+                        For Each stored In blazeQuery.Single.PaymentItemXref
+                            Dim copy As New PaymentXref
+                            copy.BlazeValue = stored.BlazeValue
+                            copy.QBPaymentItemListID = stored.QBPaymentItemListID
+                            copy.QBPaymentOffsetListID = stored.QBPaymentOffsetListID
+                            copy.QbRefundItemListID = stored.QbRefundItemListID
+                            ls_PaymentXref.Add(copy)
                         Next
                     End If
                     ' currentEntity and initialEntity receive the same list instance. Changes made
@@ -383,12 +369,12 @@ Partial Public Class AppSettingsTree
                     ' Deep Clone the 'BlazeXrefs' for use in saving to a new entity.
                     Dim ls_ProductXref As New List(Of ProductXref)
                     If Not blazeQuery.Single.ProductXref Is Nothing Then
-                        For Each pX In blazeQuery.Single.ProductXref
-                            Dim PI As New ProductXref
-                            PI.BlazeValue = pX.BlazeValue
-                            PI.QbInventoryAssetListID = pX.QbInventoryAssetListID
-                            PI.QbCostOfGoodsSoldListID = pX.QbCostOfGoodsSoldListID
-                            ls_ProductXref.Add(PI)
+                        For Each stored In blazeQuery.Single.ProductXref
+                            Dim copy As New ProductXref
+                            copy.BlazeValue = stored.BlazeValue
+                            copy.QbInventoryAssetListID = stored.QbInventoryAssetListID
+                            copy.QbCostOfGoodsSoldListID = stored.QbCostOfGoodsSoldListID
+                            ls_ProductXref.Add(copy)
                         Next
                     End If
                     currentEntity.ProductXref = ls_ProductXref
@@ -397,12 +383,12 @@ Partial Public Class AppSettingsTree
                     ' Deep Clone the 'TaxItemXrefs' for use in updating the entity.
                     Dim ls_TaxXref As New List(Of BlazeXref)
                     If Not blazeQuery.Single.TaxItemXref Is Nothing Then
-                        For Each pX In blazeQuery.Single.TaxItemXref
-                            Dim PI As New BlazeXref
-                            PI.Include = pX.Include
-                            PI.BlazeValue = pX.BlazeValue
-                            PI.QBListID = pX.QBListID
-                            ls_TaxXref.Add(PI)
+                        For Each stored In blazeQuery.Single.TaxItemXref
+                            Dim copy As New BlazeXref
+                            copy.Include = stored.Include
+                            copy.BlazeValue = stored.BlazeValue
+                            copy.QBListID = stored.QBListID
+                            ls_TaxXref.Add(copy)
                         Next
                     End If
                     currentEntity.TaxItemXref = ls_TaxXref
@@ -501,8 +487,8 @@ Partial Public Class AppSettingsTree
 
             ' An existing Id is kept on update so the record keeps its identity. Only a missing or
             ' empty Guid gets a new one.
-            If CurrentEntity.Id Is Nothing OrElse CurrentEntity.Id = Guid.Empty Then
-                CurrentEntity.Id = Guid.NewGuid
+            If currentEntity.Id Is Nothing OrElse currentEntity.Id = Guid.Empty Then
+                currentEntity.Id = Guid.NewGuid
             End If
 
             entitySettingsList.Add(currentEntity)

@@ -10,7 +10,7 @@ Imports QBSDKHelperV2
 Partial Public Class AppSettingsTree
     Inherits System.Windows.Forms.Form
 
-#Region "Form Init"
+#Region "API Test"
     Private Sub btnAPITest_Click(sender As System.Object, e As System.EventArgs) Handles btnAPITest.Click
 
         Dim result As Boolean
@@ -72,18 +72,18 @@ Partial Public Class AppSettingsTree
         If initializing = False Then
             ' With no selection, SelectedItem is Nothing, so the entity value becomes Nothing
             ' rather than an empty string.
-            currentEntity.GroupAdultMedicalBy = CType(cmbGroupAdultMedicalBy.SelectedItem, String)
+            currentEntity.GroupAdultMedicalBy = cmbGroupAdultMedicalBy.SelectedItem
         End If
 
     End Sub
 
     Private Sub cmbGroupMedicalThirdParty_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbGroupMedicalThirdParty.SelectedIndexChanged
         If initializing = False Then
-            currentEntity.GroupMedicalThirdPartyBy = CType(cmbGroupMedicalThirdParty.SelectedItem, String)
+            currentEntity.GroupMedicalThirdPartyBy = cmbGroupMedicalThirdParty.SelectedItem
         End If
     End Sub
 
-#Region "Payment Mapping"
+#Region "Combo Tooltips and Product Map"
 
     Private Sub cmbEntityQBFile_DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs) _
     Handles cmbEntityQBFile.DrawItem, cmbQBClass.DrawItem, cmbLoyaltyItem.DrawItem,
@@ -99,17 +99,17 @@ Partial Public Class AppSettingsTree
             Return
         End If
 
-        Dim myItem As System.Windows.Forms.ComboBox = TryCast(sender, System.Windows.Forms.ComboBox)
-        Dim myRow = myItem.Items(e.Index)
-        Dim s = myItem.GetItemText(myRow)
+        Dim combo As System.Windows.Forms.ComboBox = TryCast(sender, System.Windows.Forms.ComboBox)
+        Dim item = combo.Items(e.Index)
+        Dim itemText = combo.GetItemText(item)
 
         e.DrawBackground()
-        Using atomicColor As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(e.ForeColor)
-            e.Graphics.DrawString(s, e.Font, atomicColor, e.Bounds)
+        Using brush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(e.ForeColor)
+            e.Graphics.DrawString(itemText, e.Font, brush, e.Bounds)
         End Using
         ' Each drawn item's full text shows as a tooltip for 2000 ms, so names cut off by the
         ' combo width can still be read.
-        ToolTip1.Show(s, myItem, 2000)
+        ToolTip1.Show(itemText, combo, 2000)
     End Sub
 
 
@@ -127,13 +127,13 @@ Partial Public Class AppSettingsTree
     End Sub
 
     Private Sub lnkMapProducts_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkMapProducts.LinkClicked
-        Dim products As ProductItemMap = New ProductItemMap()
+        Dim productMap As ProductItemMap = New ProductItemMap()
 
         ' ShowDialog blocks until the product map closes, so the link is marked visited only
         ' afterwards.
-        products.LoadSettings(Me)
-        products.ShowDialog()
-        products.Dispose()
+        productMap.LoadSettings(Me)
+        productMap.ShowDialog()
+        productMap.Dispose()
 
         lnkMapProducts.LinkVisited = True
     End Sub
@@ -161,7 +161,7 @@ Partial Public Class AppSettingsTree
     Private Sub cmbBillDate_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbBillDate.SelectedIndexChanged
         ' There is no initializing check here, so any change to the combo, even during setup,
         ' writes BillDate.
-        currentEntity.BillDate = CType(cmbBillDate.SelectedItem, String)
+        currentEntity.BillDate = cmbBillDate.SelectedItem
     End Sub
 
 End Class

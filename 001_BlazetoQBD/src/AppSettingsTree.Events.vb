@@ -255,7 +255,7 @@ Partial Public Class AppSettingsTree
         If Not initializing Then
             ' The whole list is rebuilt from the grid after each validated row instead of patching
             ' one entry. Deleted rows are therefore dropped too.
-            Dim newDiscountXrefList As New List(Of AppClassHelper.BlazeXref)
+            Dim newXrefList As New List(Of AppClassHelper.BlazeXref)
             For Each row As DataGridViewRow In dgvDropXref.Rows
                 If Not row.IsNewRow Then
                     Dim newXrefRec As New AppClassHelper.BlazeXref
@@ -263,15 +263,15 @@ Partial Public Class AppSettingsTree
                     ' removed. The account ID is stored as it is.
                     newXrefRec.BlazeValue = row.Cells(BlazeCashDropToFromIdx).Value.ToString().Trim()
                     newXrefRec.QBListID = row.Cells(qbCashDropAcctIdx).Value.ToString()
-                    newDiscountXrefList.Add(newXrefRec)
+                    newXrefList.Add(newXrefRec)
                 End If
             Next
-            If newDiscountXrefList.Count > 1 Then
+            If newXrefList.Count > 1 Then
                 ' Sorted case-insensitively, so for example "bank", "Cash", "SAFE" come out in
                 ' that order.
-                newDiscountXrefList.Sort(Function(x, y) x.BlazeValue.ToUpper.CompareTo(y.BlazeValue.ToUpper))
+                newXrefList.Sort(Function(x, y) x.BlazeValue.ToUpper.CompareTo(y.BlazeValue.ToUpper))
             End If
-            currentEntity.CashDropXref = newDiscountXrefList
+            currentEntity.CashDropXref = newXrefList
         End If
     End Sub
 
@@ -327,19 +327,19 @@ Partial Public Class AppSettingsTree
     Private Sub dgvInvAdjustXref_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvInvAdjustXref.RowValidated
         If Not initializing Then
             ' Rebuilt and sorted the same way as the cash drop cross reference.
-            Dim newDiscountXrefList As New List(Of AppClassHelper.BlazeXref)
+            Dim newXrefList As New List(Of AppClassHelper.BlazeXref)
             For Each row As DataGridViewRow In dgvInvAdjustXref.Rows
                 If Not row.IsNewRow Then
                     Dim newXrefRec As New AppClassHelper.BlazeXref
                     newXrefRec.BlazeValue = row.Cells(BlazeInvAdjustReasonIdx).Value.ToString().Trim()
                     newXrefRec.QBListID = row.Cells(qbInvAdjustReasonAcctIdx).Value.ToString()
-                    newDiscountXrefList.Add(newXrefRec)
+                    newXrefList.Add(newXrefRec)
                 End If
             Next
-            If newDiscountXrefList.Count > 1 Then
-                newDiscountXrefList.Sort(Function(x, y) x.BlazeValue.ToUpper.CompareTo(y.BlazeValue.ToUpper))
+            If newXrefList.Count > 1 Then
+                newXrefList.Sort(Function(x, y) x.BlazeValue.ToUpper.CompareTo(y.BlazeValue.ToUpper))
             End If
-            currentEntity.InvAdjustXref = newDiscountXrefList
+            currentEntity.InvAdjustXref = newXrefList
         End If
     End Sub
 
@@ -376,8 +376,8 @@ Partial Public Class AppSettingsTree
 
             qbconn.Open(connInfo)
             If qbconn.isValidQBConnection(connInfo) Then
-                Dim qbCompany As New CompanyQuery
-                qbComp = qbCompany.GetCompany(qbconn, qbResponse)
+                Dim companyQuery As New CompanyQuery
+                qbComp = companyQuery.GetCompany(qbconn, qbResponse)
                 qbOpen = True
             End If
             If qbconn.CurrentQBCompanyFileName() Is Nothing Then
@@ -385,8 +385,8 @@ Partial Public Class AppSettingsTree
             Else
                 If Not IsNothing(qbFileInfoList) Then
                     Try
-                        Dim qbCompany As New CompanyQuery
-                        qbComp = qbCompany.GetCompany(qbconn, qbResponse)
+                        Dim companyQuery As New CompanyQuery
+                        qbComp = companyQuery.GetCompany(qbconn, qbResponse)
                         UpdateDeskTopScreenFields()
                         If qbFileInfoList IsNot Nothing Then
                             If qbFileInfoList.Count = 0 Then
@@ -441,10 +441,10 @@ Partial Public Class AppSettingsTree
     ''' </summary>
     Private Sub UpdateDeskTopScreenFields()
 
-        Dim qbHost As New HostQuery
+        Dim hostQuery As New HostQuery
         txtQBCompanyName.Text = qbComp.CompanyName
         txtQBPathOrRealm.Text = qbconn.CurrentQBCompanyFileName()
-        txtQBVersion.Text = qbHost.GetHostQuery(qbconn, qbResponse).ProductName
+        txtQBVersion.Text = hostQuery.GetHostQuery(qbconn, qbResponse).ProductName
 
     End Sub
 
@@ -502,14 +502,12 @@ Partial Public Class AppSettingsTree
     Private Sub lbQBFiles_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lbQBFiles.SelectedIndexChanged
 
         If Not initializing Then
-            Dim activeQBFilename As String
-            activeQBFilename = ""
             btnQBDesktop.Text = "New"
             btnDelete.Enabled = True
             btnSaveQBFiles.Enabled = True
-            Dim compareProperties As New List(Of String)
-            compareProperties.Add("ValidTransferAccounts")
-            If Not CompareObjects(initialQBFileInfo, currentQBFileInfo, compareProperties) Then
+            Dim ignoreProperties As New List(Of String)
+            ignoreProperties.Add("ValidTransferAccounts")
+            If Not CompareObjects(initialQBFileInfo, currentQBFileInfo, ignoreProperties) Then
                 If MessageBox.Show("Cancel current changes?", "Pending Changes", MessageBoxButtons.YesNo) = DialogResult.No Then
                     ' The flag brackets the revert so that setting SelectedIndex back does not run
                     ' this handler's logic again.

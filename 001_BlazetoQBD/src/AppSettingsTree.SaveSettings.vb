@@ -103,16 +103,16 @@ Partial Public Class AppSettingsTree
             If qbFileInfoList Is Nothing OrElse qbFileInfoList.Count = 0 Then
                 newAppSettings.QBFileInfoList = appSettings.QBFileInfoList
             Else
-                Dim newAccessList As New List(Of AppClassHelper.QBFileInfo)
+                Dim newQBFileInfoList As New List(Of AppClassHelper.QBFileInfo)
 
                 For Each qbFileInfo As AppClassHelper.QBFileInfo In qbFileInfoList
                     ' Entries whose company is "<None>" are left out of the saved list.
                     If qbFileInfo.QBCompanyname <> "<None>" Then
-                        newAccessList.Add(qbFileInfo)
+                        newQBFileInfoList.Add(qbFileInfo)
                     End If
                 Next
 
-                newAppSettings.QBFileInfoList = newAccessList
+                newAppSettings.QBFileInfoList = newQBFileInfoList
             End If
 
             If entitySettingsList Is Nothing OrElse entitySettingsList.Count = 0 Then
