@@ -3,7 +3,7 @@ Public Class GenerateProductMap
     ''' <summary>
     ''' Not reset in LoadSettings, so a second call keeps adding rows and height.
     ''' </summary>
-    Dim paramaterRows As Integer = 0
+    Dim parameterRows As Integer = 0
 
     Friend Sub LoadSettings()
         lblStatus.Text = ""
@@ -21,9 +21,9 @@ Public Class GenerateProductMap
         ' so the whole list is visible up front.
         For Each ent In AppMethodHelper.appSettings.BlazeEntitySettings
             If ent.ProductXref Is Nothing OrElse ent.ProductXref.Count = 0 Then
-                paramaterRows += 1
+                parameterRows += 1
                 'Need to increase the hgt of form if more than 2 rows
-                If paramaterRows > 1 Then
+                If parameterRows > 1 Then
                     ' The form grows by the same 30 pixels used for row spacing.
                     Me.Height += 30
                 End If
@@ -54,7 +54,6 @@ Public Class GenerateProductMap
                     lblQBFileStatus.Text = "Connecting to " & IO.Path.GetFileName(entity.QBFullFileName)
                     lblQBFileStatus.Refresh()
 
-                    Dim openConn = True 'Set this false to not bother to open Qb connection and maybe handle it at the outside level
                     AppMethodHelper.qbconn = New QBSDKHelperV2.QBSDKHelper.QBConnection()
                     AppMethodHelper.connInfo.UseCurrentOpenQBFile = AppMethodHelper.useCurrentOpenQBFile
                     AppMethodHelper.connInfo.QbFileAndPath = entity.QBFullFileName
@@ -69,10 +68,10 @@ Public Class GenerateProductMap
                         lblQBFileStatus.Text = IO.Path.GetFileName(AppMethodHelper.ActiveQBFileAndPath)
                         lblQBFileStatus.Refresh()
                         Dim lstXref As New List(Of AppClassHelper.ProductXref)
-                        Dim products = BlazeAPIHelper.BlazeAPI.APIProductCategories.GetProductCategories("YOUR_BLAZE_AUTH_KEY", entity.ShopKey)
-                        If products IsNot Nothing AndAlso products.values.Count > 0 Then
-                            For Each prod In products.values
-                                lstXref.Add(CreateProductMap(entity, prod.name))
+                        Dim categories = BlazeAPIHelper.BlazeAPI.APIProductCategories.GetProductCategories("YOUR_BLAZE_AUTH_KEY", entity.ShopKey)
+                        If categories IsNot Nothing AndAlso categories.values.Count > 0 Then
+                            For Each category In categories.values
+                                lstXref.Add(CreateProductMap(entity, category.name))
                             Next
                         Else
                             MessageBox.Show("Blaze Product Categories Not setup")
@@ -146,8 +145,7 @@ Public Class GenerateProductMap
                         cbName = "cb" & entity.EntityName.Replace(" ", "_").Replace("'", "")
                         For Each ct As Control In panEntity.Controls
                             If ct.Name = cbName Then
-                                Dim cbx As CheckBox = CType(ct, CheckBox)
-                                cbx.Checked = True
+                                CType(ct, CheckBox).Checked = True
                                 Exit For
                             End If
                         Next
@@ -197,8 +195,8 @@ Public Class GenerateProductMap
         Dim name As String = "lbl" & prompt.Replace(" ", "_").Replace("'", "")
         Dim newCtrl As New System.Windows.Forms.Label()
         panEntity.Controls.Add(newCtrl)
-        ' paramaterRows has already been incremented, so row 1 sits at 22 and row 2 at 52.
-        newCtrl.Top = (paramaterRows * 30) - 8
+        ' parameterRows has already been incremented, so row 1 sits at 22 and row 2 at 52.
+        newCtrl.Top = (parameterRows * 30) - 8
         newCtrl.Left = 50
         newCtrl.Name = name
         newCtrl.Text = prompt
@@ -212,7 +210,7 @@ Public Class GenerateProductMap
         Dim name As String = "cb" & prompt.Replace(" ", "_").Replace("'", "")
         Dim newCtrl As New System.Windows.Forms.CheckBox()
         panEntity.Controls.Add(newCtrl)
-        newCtrl.Top = (paramaterRows * 30) - 8
+        newCtrl.Top = (parameterRows * 30) - 8
         newCtrl.Left = 10
         newCtrl.Name = name
         newCtrl.Text = ""

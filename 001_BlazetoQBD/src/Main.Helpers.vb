@@ -125,7 +125,6 @@ Partial Public Class Main
 
         Try
             fileDialog.AddExtension = True
-            fileDialog.AddExtension = True
             fileDialog.InitialDirectory = logFolder
             fileDialog.Filter = "Logs and Summaries|*.log; *.xlsx"
             Dim results As DialogResult = fileDialog.ShowDialog()
@@ -187,7 +186,6 @@ Partial Public Class Main
         If maxValue < minValue Then maxValue = minValue
         progressBar.Maximum = maxValue    ' set that value
         progressBar.Value = minValue      ' set the bar value to be the minimum
-        Dim percentValue As Integer = 0
         progressBar.Visible = True
 
     End Sub
@@ -247,8 +245,6 @@ Partial Public Class Main
             lblQBFileStatus.ForeColor = Color.Red
             lblQBFileStatus.Text = "Connecting to " & System.IO.Path.GetFileName(qbFullFileName)
             lblQBFileStatus.Refresh()
-
-            Dim conInfoSuccess As Boolean = True
 
             ' The previous connection is closed before this one opens. If the new one fails,
             ' ActiveQBFileAndPath stays empty, so the next call tries again instead of matching a

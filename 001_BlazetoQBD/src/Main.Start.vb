@@ -94,8 +94,6 @@ Partial Public Class Main
     End Sub
 
     Private Sub ProcessAllEntities()
-        Dim disp As String = ""
-
         If appSettings.BlazeEntitySettings.Count > 0 Then
             ' An exception from ProcessReceipts is not caught per entity, so it stops all
             ' remaining entities and is logged below.
@@ -107,19 +105,19 @@ Partial Public Class Main
                     ' Refresh repaints the label now, so the text shows before the long-running
                     ' calls that follow.
                     lblAllEntitiesStatus.Refresh()
-                    Dim validat As Boolean = New Boolean
+                    Dim validated As Boolean = False
 
                     Try
                         lblAllEntitiesStatus.Text = "Begin Processing Entity - Verify Shop Key and API Connection " + be.EntityName
                         lblAllEntitiesStatus.Refresh()
-                        ' A failed check is only logged; validat stays False, so this entity is
+                        ' A failed check is only logged; validated stays False, so this entity is
                         ' skipped and the loop moves on to the next one.
-                        validat = BlazeAPI.TestConnection("YOUR_BLAZE_MASTER_KEY", be.ShopKey)
+                        validated = BlazeAPI.TestConnection("YOUR_BLAZE_MASTER_KEY", be.ShopKey)
                     Catch ex As Exception
                         CommonMethod.LogEntry(logFile, "Invalid Shop Key for " + be.EntityName)
                     End Try
 
-                    If validat = True Then
+                    If validated = True Then
                         ProcessReceipts(be)
                         CommonMethod.LogEntry(logFile, "End Processing Entity " + be.EntityName)
                         lblAllEntitiesStatus.Text = "End Processing Entity " + be.EntityName

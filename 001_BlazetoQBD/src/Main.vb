@@ -13,9 +13,7 @@ Partial Public Class Main
 
         ' Any non-BlazeEntity item throws InvalidCastException here, while no selection passes
         ' Nothing on to ProcessBills.
-        Dim selectedBlazeEntity As AppClassHelper.BlazeEntity = CType(cmbSelectLocation.SelectedItem, AppClassHelper.BlazeEntity)
-
-        ProcessBills(selectedBlazeEntity)
+        ProcessBills(CType(cmbSelectLocation.SelectedItem, AppClassHelper.BlazeEntity))
 
         ' VB treats a Nothing string as equal to "", so an unset dbErrMessage also counts as
         ' success; the message shows only when the GUI is not hidden.

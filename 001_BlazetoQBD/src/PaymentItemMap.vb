@@ -29,15 +29,14 @@ Public Class PaymentItemMap
     ''' each one not already listed. Existing rows and their selections are left untouched.
     ''' </summary>
     Private Sub btnGetPaymentMethods_Click(sender As Object, e As EventArgs) Handles btnGetPaymentMethods.Click
-        Dim errMsg As String = ""
         Dim offsetCnt As Integer = 0
         Dim moreTrans As Boolean = True
         ' The window runs from 31 days ago through yesterday, one query day at a time. That is 31
         ' calendar days, and today is not queried.
-        Dim strQueryDate As Date = Date.Now.AddDays(-31)
+        Dim queryDate As Date = Date.Now.AddDays(-31)
         Dim transactions As Transaction
         Dim transValue As Value
-        Dim EndQueryDate As Date
+        Dim endQueryDate As Date
         Dim paymentMethods As List(Of String)
         Dim paymentOption As String
         Dim shopId As String
@@ -47,15 +46,15 @@ Public Class PaymentItemMap
         paymentMethods = New List(Of String)
 
         'GetTransactions
-        EndQueryDate = Date.Now.AddDays(-1)
+        endQueryDate = Date.Now.AddDays(-1)
         shopId = parentAppSettings.currentEntity.ShopKey
 
         LblStatus.Visible = True
         Try
             ' Compares date parts only, so the time of day of Date.Now does not add or drop the
             ' last day.
-            While Not strQueryDate.Date > EndQueryDate.Date
-                LblStatus.Text = "Retrieving Payment Types from past 30 days... " & strQueryDate.ToShortDateString
+            While Not queryDate.Date > endQueryDate.Date
+                LblStatus.Text = "Retrieving Payment Types from past 30 days... " & queryDate.ToShortDateString
                 LblStatus.Refresh()
                 ' Pages of 100. A full page means there may be more, so the offset advances. For
                 ' example, 250 transactions on one day are fetched at offsets 0, 100 and 200, and
@@ -64,7 +63,7 @@ Public Class PaymentItemMap
                 While moreTrans = True
                     transactions = APITransactions.GetTransactions("YOUR_BLAZE_API_KEY",
                                                                    shopId,
-                                                                   strQueryDate.ToShortDateString,
+                                                                   queryDate.ToShortDateString,
                                                                    offsetCnt.ToString,
                                                                    "100")
 
@@ -94,7 +93,7 @@ Public Class PaymentItemMap
                 ' at the previous day's offset, or skip its inner loop entirely.
                 moreTrans = True
                 offsetCnt = 0
-                strQueryDate = strQueryDate.AddDays(1)
+                queryDate = queryDate.AddDays(1)
             End While
 
         Catch ex As Exception
@@ -257,10 +256,10 @@ Public Class PaymentItemMap
                     If String.IsNullOrEmpty(paymentXref.QBPaymentItemListID) Then
                         dgvPaymentItemMap.Rows(k).Cells(qbPaymentItemIdx).Value = qbItemPayment.ListID
                     Else
-                        Dim something = (From x In parentAppSettings.qbPaymentItemList
+                        Dim matches = (From x In parentAppSettings.qbPaymentItemList
                             Where x.ListID = paymentXref.QBPaymentItemListID)
-                        If something.Count = 1 Then
-                            dgvPaymentItemMap.Rows(k).Cells(qbPaymentItemIdx).Value = something.Single.ListID
+                        If matches.Count = 1 Then
+                            dgvPaymentItemMap.Rows(k).Cells(qbPaymentItemIdx).Value = matches.Single.ListID
                         Else
                             dgvPaymentItemMap.Rows(k).Cells(qbPaymentItemIdx).Value = qbItemPayment.ListID
                         End If
@@ -270,11 +269,11 @@ Public Class PaymentItemMap
                     If String.IsNullOrEmpty(paymentXref.QBPaymentOffsetListID) Then
                         dgvPaymentItemMap.Rows(k).Cells(qbOffsetItemIdx).Value = qbOtherChargeItem.ListID
                     Else
-                        Dim something = (From x In parentAppSettings.qbPaymentOffsetItemList
+                        Dim matches = (From x In parentAppSettings.qbPaymentOffsetItemList
                             Where x.ListID = paymentXref.QBPaymentOffsetListID)
 
-                        If something.Count = 1 Then
-                            dgvPaymentItemMap.Rows(k).Cells(qbOffsetItemIdx).Value = something.Single.ListID
+                        If matches.Count = 1 Then
+                            dgvPaymentItemMap.Rows(k).Cells(qbOffsetItemIdx).Value = matches.Single.ListID
                         Else
                             dgvPaymentItemMap.Rows(k).Cells(qbOffsetItemIdx).Value = qbOtherChargeItem.ListID
                         End If
@@ -282,11 +281,11 @@ Public Class PaymentItemMap
                     If String.IsNullOrEmpty(paymentXref.QbRefundItemListID) Then
                         dgvPaymentItemMap.Rows(k).Cells(qbRefundItemIdx).Value = qbRefundItem.ListID
                     Else
-                        Dim something = (From x In parentAppSettings.qbRefundItemList
+                        Dim matches = (From x In parentAppSettings.qbRefundItemList
                             Where x.ListID = paymentXref.QbRefundItemListID)
 
-                        If something.Count = 1 Then
-                            dgvPaymentItemMap.Rows(k).Cells(qbRefundItemIdx).Value = something.Single.ListID
+                        If matches.Count = 1 Then
+                            dgvPaymentItemMap.Rows(k).Cells(qbRefundItemIdx).Value = matches.Single.ListID
                         Else
                             dgvPaymentItemMap.Rows(k).Cells(qbRefundItemIdx).Value = qbRefundItem.ListID
                         End If
@@ -354,13 +353,10 @@ Public Class PaymentItemMap
     Private Sub dgvPaymentItemMap_RowValidating(sender As Object, e As DataGridViewCellCancelEventArgs) Handles dgvPaymentItemMap.RowValidating
         Dim rowIdx As Integer
         Dim blazeItem As String
-        Dim qbItem As String
 
         If Not initializing Then
             If Not dgvPaymentItemMap.Rows(e.RowIndex).IsNewRow Then
                 blazeItem = dgvPaymentItemMap.Rows(e.RowIndex).Cells(blazepaymentItemIdx).FormattedValue.ToString.Trim.ToUpper
-                qbItem = ""
-                If Not dgvPaymentItemMap.Rows(e.RowIndex).Cells(qbPaymentItemIdx).Value Is Nothing Then qbItem = dgvPaymentItemMap.Rows(e.RowIndex).Cells(qbPaymentItemIdx).Value.ToString.Trim.ToUpper
 
                 If dgvPaymentItemMap.Rows(e.RowIndex).Cells(qbPaymentItemIdx).FormattedValue = "<Not Selected>" Or
                     dgvPaymentItemMap.Rows(e.RowIndex).Cells(qbRefundItemIdx).FormattedValue = "<Not Selected>" Or
@@ -433,7 +429,6 @@ Public Class PaymentItemMap
         Dim row As DataGridViewRow
         Dim rowIdx As Integer
         Dim blazeItem As String
-        Dim qbItem As String
         Dim validQbItems = True
 
         ValidateGrid = True
@@ -441,8 +436,6 @@ Public Class PaymentItemMap
             row = dgvPaymentItemMap.Rows(rowIdx)
             If Not row.IsNewRow Then
                 blazeItem = row.Cells(blazepaymentItemIdx).FormattedValue.ToString.Trim.ToUpper
-                qbItem = ""
-                If Not row.Cells(qbPaymentItemIdx).Value Is Nothing Then qbItem = row.Cells(qbPaymentItemIdx).Value.ToString.Trim.ToUpper
 
                 If dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentItemIdx).FormattedValue = "<Not Selected>" Or
                     dgvPaymentItemMap.Rows(rowIdx).Cells(qbOffsetItemIdx).FormattedValue = "<Not Selected>" Then

@@ -32,15 +32,15 @@ Public Class ProductItemMap
 
         Try
 
-            Dim blazeProducts = BlazeAPIHelper.BlazeAPI.APIProductCategories.GetProductCategories("<BLAZE_API_KEY>", parentAppSettings.currentEntity.ShopKey)
+            Dim categories = BlazeAPIHelper.BlazeAPI.APIProductCategories.GetProductCategories("<BLAZE_API_KEY>", parentAppSettings.currentEntity.ShopKey)
             Dim productTypes As New List(Of String)
 
             ' Only active categories are offered. A null or empty response leaves the grid
             ' unchanged.
-            If blazeProducts IsNot Nothing AndAlso blazeProducts.values.Count > 0 Then
-                For Each v In blazeProducts.values
-                    If v.active = True Then
-                        productTypes.Add(v.name)
+            If categories IsNot Nothing AndAlso categories.values.Count > 0 Then
+                For Each category In categories.values
+                    If category.active = True Then
+                        productTypes.Add(category.name)
                     End If
                 Next
             Else
@@ -122,16 +122,16 @@ Public Class ProductItemMap
 
         ' This entry has an empty ListID. Empty saved IDs, unknown IDs and data errors all resolve
         ' to it.
-        Dim qbSublevel As New QBSDKHelperV2.QBSDKHelper.Account
-        qbSublevel.ListID = ""
-        qbSublevel.FullName = "<Not Selected>"
+        Dim notSelectedAccount As New QBSDKHelperV2.QBSDKHelper.Account
+        notSelectedAccount.ListID = ""
+        notSelectedAccount.FullName = "<Not Selected>"
         ' The entry is inserted after sorting so it stays first. This changes the list held by the
         ' settings object, not a copy.
         parentAppSettings.qbInvAdjustInvAssetAccountList.Sort(Function(x As QBSDKHelperV2.QBSDKHelper.Account, y As QBSDKHelperV2.QBSDKHelper.Account) x.FullName.CompareTo(y.FullName))
-        parentAppSettings.qbInvAdjustInvAssetAccountList.Insert(0, qbSublevel)
+        parentAppSettings.qbInvAdjustInvAssetAccountList.Insert(0, notSelectedAccount)
 
         parentAppSettings.qbInvAdjustCOGSAccountList.Sort(Function(x As QBSDKHelperV2.QBSDKHelper.Account, y As QBSDKHelperV2.QBSDKHelper.Account) x.FullName.CompareTo(y.FullName))
-        parentAppSettings.qbInvAdjustCOGSAccountList.Insert(0, qbSublevel)
+        parentAppSettings.qbInvAdjustCOGSAccountList.Insert(0, notSelectedAccount)
 
         BlazeProductXRefList = New List(Of AppClassHelper.ProductXref)
         dgvProductMap.AllowUserToDeleteRows = True
@@ -170,32 +170,32 @@ Public Class ProductItemMap
                 dgvProductMap.Rows(rowIdx).Cells(BlazeProductIdx).Value = p.BlazeValue
 
                 If String.IsNullOrEmpty(p.QbInventoryAssetListID) Then
-                    dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = qbSublevel.ListID
+                    dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = notSelectedAccount.ListID
                 Else
                     Dim acctList = (From c In parentAppSettings.qbInvAdjustInvAssetAccountList Where c.ListID = p.QbInventoryAssetListID)
                     If acctList.Count = 1 Then
                         dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = acctList.Single.ListID
                     Else
-                        dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = qbSublevel.ListID
+                        dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = notSelectedAccount.ListID
                     End If
                 End If
 
                 If String.IsNullOrEmpty(p.QbCostOfGoodsSoldListID) Then
-                    dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).Value = qbSublevel.ListID
+                    dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).Value = notSelectedAccount.ListID
                 Else
                     Dim acctList = (From c In parentAppSettings.qbInvAdjustCOGSAccountList Where c.ListID = p.QbCostOfGoodsSoldListID)
                     If acctList.Count = 1 Then
                         dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).Value = acctList.Single.ListID
                     Else
-                        dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).Value = qbSublevel.ListID
+                        dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).Value = notSelectedAccount.ListID
                     End If
                 End If
 
             Next
         Else
             If dgvProductMap.Rows.Count > 0 Then
-                dgvProductMap.Rows(0).Cells(qbInventoryAssetIdx).Value = qbSublevel.ListID
-                dgvProductMap.Rows(0).Cells(qbCostOfGoodsSoldIdx).Value = qbSublevel.ListID
+                dgvProductMap.Rows(0).Cells(qbInventoryAssetIdx).Value = notSelectedAccount.ListID
+                dgvProductMap.Rows(0).Cells(qbCostOfGoodsSoldIdx).Value = notSelectedAccount.ListID
             End If
         End If
         initializing = False
@@ -361,7 +361,6 @@ Public Class ProductItemMap
     ''' </summary>
     Private Function ValidateGrid() As Boolean
         Dim isGoodGrid As Boolean = True
-        Dim isFirstPass As Boolean = True
 
         For rowIdx As Integer = 0 To dgvProductMap.Rows.Count - 1
             Dim row = dgvProductMap.Rows(rowIdx)

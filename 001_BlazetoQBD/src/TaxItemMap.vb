@@ -30,10 +30,10 @@ Public Class TaxItemMap
             'get possible list of values from BLAZE
             blazeDataSource = New BlazeData()
 
-            Dim availX As New List(Of String)
-            availX.Add(blazeDataSource.TaxesDescriptionName)
-            availX.Add(blazeDataSource.TaxesRateName)
-            availX.Add(blazeDataSource.TaxesIncludedName)
+            Dim availableTaxNames As New List(Of String)
+            availableTaxNames.Add(blazeDataSource.TaxesDescriptionName)
+            availableTaxNames.Add(blazeDataSource.TaxesRateName)
+            availableTaxNames.Add(blazeDataSource.TaxesIncludedName)
 
         Catch ex As Exception
             MessageBox.Show("Exception Error: " + ex.Message, "Exception Error", MessageBoxButtons.OK)
@@ -160,7 +160,7 @@ Public Class TaxItemMap
         If parentAppSettings.qbSalesTaxItemList.Count = 0 Then
             ' Items are fetched only when a QB file is selected in the parent's combo. Otherwise
             ' the list stays empty.
-            If Not String.IsNullOrEmpty(CStr(parentAppSettings.cmbEntityQBFile.SelectedValue)) Then
+            If Not String.IsNullOrEmpty(parentAppSettings.cmbEntityQBFile.SelectedValue) Then
                 parentAppSettings.qbSalesTaxItemList = AppMethodHelper.GetItemOtherChargeList(QBSDKHelperV2.QBSDKHelper.ActiveStatus.ActiveOnly)
             End If
             ' With no items, the blank entry is still inserted, leaving a list of just "<Not
@@ -221,17 +221,17 @@ Public Class TaxItemMap
         If parentAppSettings.currentEntity.TaxItemXref IsNot Nothing Then
             If parentAppSettings.currentEntity.TaxItemXref.Count > 0 Then
                 initializing = True
-                For Each ClientTaxItem As BlazeXref In parentAppSettings.currentEntity.TaxItemXref
+                For Each savedTaxItem As BlazeXref In parentAppSettings.currentEntity.TaxItemXref
                     Dim newRowIdx As Integer = dgvTaxItemMap.Rows.Add()
-                    If ClientTaxItem.Include Then
+                    If savedTaxItem.Include Then
                         dgvTaxItemMap.Rows(newRowIdx).Cells(includeItemIdx).Value = True
                     Else
                         dgvTaxItemMap.Rows(newRowIdx).Cells(includeItemIdx).Value = False
                     End If
-                    dgvTaxItemMap.Rows(newRowIdx).Cells(blazeTaxItemIdx).Value = ClientTaxItem.BlazeValue
+                    dgvTaxItemMap.Rows(newRowIdx).Cells(blazeTaxItemIdx).Value = savedTaxItem.BlazeValue
                     ' The saved ListID is assigned as is. If it is not in the combo list, the
                     ' DataError handler resets it to "".
-                    dgvTaxItemMap.Rows(newRowIdx).Cells(qbTaxItemIdx).Value = ClientTaxItem.QBListID
+                    dgvTaxItemMap.Rows(newRowIdx).Cells(qbTaxItemIdx).Value = savedTaxItem.QBListID
                 Next
                 initializing = False
             End If
@@ -256,11 +256,6 @@ Public Class TaxItemMap
         'blank or duplicate items in header row
         'gets the old values - but only if cell is dataValid
         Dim dataFieldValue As String = dgvTaxItemMap.Rows(e.RowIndex).Cells(blazeTaxItemIdx).FormattedValue.ToString.Trim.ToUpper
-        Dim qbItemValue As String = ""
-        ' The combo cell value can be Nothing, so it is checked before ToString.
-        If dgvTaxItemMap.Rows(e.RowIndex).Cells(qbTaxItemIdx).Value IsNot Nothing Then 'the first time determines a blank cell is null on entry
-            qbItemValue = dgvTaxItemMap.Rows(e.RowIndex).Cells(qbTaxItemIdx).Value.ToString.Trim.ToUpper
-        End If
         If String.IsNullOrEmpty(dataFieldValue) Then
             MessageBox.Show("The blaze Tax cannot be blank")
             dgvTaxItemMap.CurrentCell = dgvTaxItemMap.Rows(e.RowIndex).Cells(blazeTaxItemIdx)
