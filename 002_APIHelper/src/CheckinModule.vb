@@ -55,11 +55,11 @@ Public Module CheckinModule
 
             prodActivity.ActivityItem = activityItem
 
-            Dim PayloadJsofrV2 As JObject = JObject.FromObject(prodActivity)
+            Dim PayloadJson As JObject = JObject.FromObject(prodActivity)
 
             Dim data As Byte()
 
-            data = Encoding.UTF8.GetBytes(PayloadJsofrV2.ToString)
+            data = Encoding.UTF8.GetBytes(PayloadJson.ToString)
 
             Dim postUrl As String = ""
             If isTestURL Then
@@ -140,11 +140,11 @@ Public Module CheckinModule
 
             prodActivity.ActivityItem = activityItem
 
-            Dim PayloadJsofrV2 As JObject = JObject.FromObject(prodActivity)
+            Dim PayloadJson As JObject = JObject.FromObject(prodActivity)
 
             Dim data As Byte()
 
-            data = Encoding.UTF8.GetBytes(PayloadJsofrV2.ToString)
+            data = Encoding.UTF8.GetBytes(PayloadJson.ToString)
 
             Dim postUrl As String = ""
             If isTestURL Then
@@ -362,11 +362,11 @@ Public Module CheckinModule
 
             prodActivity.ActivityItem = activityItem
 
-            Dim PayloadJsofrV2 As JObject = JObject.FromObject(prodActivity)
+            Dim PayloadJson As JObject = JObject.FromObject(prodActivity)
 
             Dim data As Byte()
 
-            data = Encoding.UTF8.GetBytes(PayloadJsofrV2.ToString)
+            data = Encoding.UTF8.GetBytes(PayloadJson.ToString)
 
             Dim postUrl As String = ""
             If isTestURL Then
@@ -454,11 +454,11 @@ Public Module CheckinModule
 
             prodActivity.ActivityItem = activityItem
 
-            Dim PayloadJsofrV2 As JObject = JObject.FromObject(prodActivity)
+            Dim PayloadJson As JObject = JObject.FromObject(prodActivity)
 
             Dim data As Byte()
 
-            data = Encoding.UTF8.GetBytes(PayloadJsofrV2.ToString)
+            data = Encoding.UTF8.GetBytes(PayloadJson.ToString)
 
             Dim postUrl As String = ""
             If isTestURL Then
@@ -982,11 +982,11 @@ Public Module CheckinModule
 
             prodActivity.JalvarelActivityItem = activityItem
 
-            Dim PayloadJsofrV2 As JObject = JObject.FromObject(prodActivity)
+            Dim PayloadJson As JObject = JObject.FromObject(prodActivity)
 
             Dim data As Byte()
 
-            data = Encoding.UTF8.GetBytes(PayloadJsofrV2.ToString)
+            data = Encoding.UTF8.GetBytes(PayloadJson.ToString)
 
             Dim postUrl As String = ""
             If isTestURL Then

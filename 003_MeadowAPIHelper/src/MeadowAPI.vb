@@ -616,7 +616,7 @@ Public Class MeadowAPI
         Dim responseDataPurchaseOrders As New PurchaseOrders.PurchaseOrdersRoot
         Dim lstPurchaseOrders As New List(Of PurchaseOrders.PurchaseOrder)
         Dim startingOn = "-1"
-        Dim strPurchaseOURL As String = ""
+        Dim strPurchaseOrdersURL As String = ""
         Dim dateToCheck As Date
 
         Try
@@ -642,12 +642,12 @@ Public Class MeadowAPI
                 If startingOn = "-1" Then
                     ' The first page has no date filter, so the walk starts at the newest purchase
                     ' order.
-                    strPurchaseOURL = apiTableURL
+                    strPurchaseOrdersURL = apiTableURL
                 Else
-                    strPurchaseOURL = apiTableURL & "?startingAfter=" & startingOn
+                    strPurchaseOrdersURL = apiTableURL & "?startingAfter=" & startingOn
                 End If
 
-                Dim request As WebRequest = WebRequest.Create(strPurchaseOURL)
+                Dim request As WebRequest = WebRequest.Create(strPurchaseOrdersURL)
                 request.Timeout = 120000
                 request.Method = "GET"
                 request.ContentType = "application/json"
