@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Blaze_to_QBD
 
-''' <summary>The Bills button: bills and vendor credits (job 4, spec 6).</summary>
+''' <summary>The Bills button: bills and vendor credits.</summary>
 Public Class BillTests
 
     Private Shared Function ProcessBills(Optional cutoff As Date? = Nothing, Optional choose As Boolean = True) As List(Of String)

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Blaze_to_QBD
 
-''' <summary>File &gt; Delete Transactions (job 6, spec 7).</summary>
+''' <summary>File &gt; Delete Transactions.</summary>
 Public Class DeleteTransactionsTests
 
     ''' <summary>Writes the receipts of 13 and 14 December, then opens Delete Transactions from the

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Blaze_to_QBD
 
-''' <summary>The program's start and its main window (jobs 1, 2 and 7).</summary>
+''' <summary>The program's start and its main window.</summary>
 Public Class MainTests
 
     <Fact>

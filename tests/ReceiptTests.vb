@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Blaze_to_QBD
 
-''' <summary>The Receipts button and the unattended run (jobs 3 and 5, spec 5).</summary>
+''' <summary>The Receipts button and the unattended run.</summary>
 Public Class ReceiptTests
 
     ''' <summary>Starts the program, chooses the sample location and presses Receipts with the days

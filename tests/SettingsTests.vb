@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Blaze_to_QBD
 
-''' <summary>File &gt; Settings: the General, QB Files and Entity panels and the three maps (jobs 8-10).</summary>
+''' <summary>File &gt; Settings: the General, QB Files and Entity panels and the three maps.</summary>
 Public Class SettingsTests
 
     Private Const GreenLeafFile As String = "../qb/GreenLeaf.qbw.xml"
