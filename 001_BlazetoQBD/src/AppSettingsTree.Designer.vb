@@ -39,7 +39,7 @@ Partial Class AppSettingsTree
         Me.lblCreditItem = New System.Windows.Forms.Label()
         Me.lblDiscountItem = New System.Windows.Forms.Label()
         Me.tcEntity = New System.Windows.Forms.TabControl()
-        Me.tcEntitySalesReceipts = New System.Windows.Forms.TabPage()
+        Me.tpEntitySalesReceipts = New System.Windows.Forms.TabPage()
         Me.gbSalesReceipts = New System.Windows.Forms.GroupBox()
         Me.cmbDeliveryDiscountItem = New System.Windows.Forms.ComboBox()
         Me.lblDeliveryDiscount = New System.Windows.Forms.Label()
@@ -72,7 +72,7 @@ Partial Class AppSettingsTree
         Me.lblSalesRecCustomer = New System.Windows.Forms.Label()
         Me.dtReceiptLastProcessed = New System.Windows.Forms.DateTimePicker()
         Me.lblReceiptLastProcessed = New System.Windows.Forms.Label()
-        Me.tcEntityBills = New System.Windows.Forms.TabPage()
+        Me.tpEntityBills = New System.Windows.Forms.TabPage()
         Me.gbBills = New System.Windows.Forms.GroupBox()
         Me.cmbBillDate = New System.Windows.Forms.ComboBox()
         Me.lblBillDate = New System.Windows.Forms.Label()
@@ -85,7 +85,7 @@ Partial Class AppSettingsTree
         Me.lblBillAPAccount = New System.Windows.Forms.Label()
         Me.lblBillLastProcessed = New System.Windows.Forms.Label()
         Me.dtBillLastProcessed = New System.Windows.Forms.DateTimePicker()
-        Me.tcEntityCashDrop = New System.Windows.Forms.TabPage()
+        Me.tpEntityCashDrop = New System.Windows.Forms.TabPage()
         Me.gbCashDrop = New System.Windows.Forms.GroupBox()
         Me.cmbDropClearingAccount = New System.Windows.Forms.ComboBox()
         Me.lblDropClearingAccount = New System.Windows.Forms.Label()
@@ -93,7 +93,7 @@ Partial Class AppSettingsTree
         Me.dgvDropXref = New System.Windows.Forms.DataGridView()
         Me.lblDropLastProcessed = New System.Windows.Forms.Label()
         Me.dtDropLastProcessed = New System.Windows.Forms.DateTimePicker()
-        Me.tcEntityInvAdjust = New System.Windows.Forms.TabPage()
+        Me.tpEntityInvAdjust = New System.Windows.Forms.TabPage()
         Me.gbInvAdjust = New System.Windows.Forms.GroupBox()
         Me.cmbInvAdjustCOGSAccount = New System.Windows.Forms.ComboBox()
         Me.lblInvAdjustCOGSAccount = New System.Windows.Forms.Label()
@@ -163,14 +163,14 @@ Partial Class AppSettingsTree
         Me.scSettings.SuspendLayout()
         Me.panEntity.SuspendLayout()
         Me.tcEntity.SuspendLayout()
-        Me.tcEntitySalesReceipts.SuspendLayout()
+        Me.tpEntitySalesReceipts.SuspendLayout()
         Me.gbSalesReceipts.SuspendLayout()
-        Me.tcEntityBills.SuspendLayout()
+        Me.tpEntityBills.SuspendLayout()
         Me.gbBills.SuspendLayout()
-        Me.tcEntityCashDrop.SuspendLayout()
+        Me.tpEntityCashDrop.SuspendLayout()
         Me.gbCashDrop.SuspendLayout()
         CType(Me.dgvDropXref, System.ComponentModel.ISupportInitialize).BeginInit()
-        Me.tcEntityInvAdjust.SuspendLayout()
+        Me.tpEntityInvAdjust.SuspendLayout()
         Me.gbInvAdjust.SuspendLayout()
         CType(Me.dgvInvAdjustXref, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.panSharedFolder.SuspendLayout()
@@ -495,26 +495,26 @@ Partial Class AppSettingsTree
         Me.tcEntity.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.tcEntity.Controls.Add(Me.tcEntitySalesReceipts)
-        Me.tcEntity.Controls.Add(Me.tcEntityBills)
-        Me.tcEntity.Controls.Add(Me.tcEntityCashDrop)
-        Me.tcEntity.Controls.Add(Me.tcEntityInvAdjust)
+        Me.tcEntity.Controls.Add(Me.tpEntitySalesReceipts)
+        Me.tcEntity.Controls.Add(Me.tpEntityBills)
+        Me.tcEntity.Controls.Add(Me.tpEntityCashDrop)
+        Me.tcEntity.Controls.Add(Me.tpEntityInvAdjust)
         Me.tcEntity.Location = New System.Drawing.Point(172, 222)
         Me.tcEntity.Name = "tcEntity"
         Me.tcEntity.SelectedIndex = 0
         Me.tcEntity.Size = New System.Drawing.Size(610, 325)
         Me.tcEntity.TabIndex = 230
         '
-        'tcEntitySalesReceipts
+        'tpEntitySalesReceipts
         '
-        Me.tcEntitySalesReceipts.Controls.Add(Me.gbSalesReceipts)
-        Me.tcEntitySalesReceipts.Location = New System.Drawing.Point(4, 24)
-        Me.tcEntitySalesReceipts.Name = "tcEntitySalesReceipts"
-        Me.tcEntitySalesReceipts.Padding = New System.Windows.Forms.Padding(3)
-        Me.tcEntitySalesReceipts.Size = New System.Drawing.Size(602, 297)
-        Me.tcEntitySalesReceipts.TabIndex = 0
-        Me.tcEntitySalesReceipts.Text = "Sales Receipts"
-        Me.tcEntitySalesReceipts.UseVisualStyleBackColor = True
+        Me.tpEntitySalesReceipts.Controls.Add(Me.gbSalesReceipts)
+        Me.tpEntitySalesReceipts.Location = New System.Drawing.Point(4, 24)
+        Me.tpEntitySalesReceipts.Name = "tpEntitySalesReceipts"
+        Me.tpEntitySalesReceipts.Padding = New System.Windows.Forms.Padding(3)
+        Me.tpEntitySalesReceipts.Size = New System.Drawing.Size(602, 297)
+        Me.tpEntitySalesReceipts.TabIndex = 0
+        Me.tpEntitySalesReceipts.Text = "Sales Receipts"
+        Me.tpEntitySalesReceipts.UseVisualStyleBackColor = True
         '
         'gbSalesReceipts
         '
@@ -857,16 +857,16 @@ Partial Class AppSettingsTree
         Me.lblReceiptLastProcessed.TabIndex = 7
         Me.lblReceiptLastProcessed.Text = "Receipt Processed"
         '
-        'tcEntityBills
+        'tpEntityBills
         '
-        Me.tcEntityBills.Controls.Add(Me.gbBills)
-        Me.tcEntityBills.Location = New System.Drawing.Point(4, 24)
-        Me.tcEntityBills.Name = "tcEntityBills"
-        Me.tcEntityBills.Padding = New System.Windows.Forms.Padding(3)
-        Me.tcEntityBills.Size = New System.Drawing.Size(602, 297)
-        Me.tcEntityBills.TabIndex = 1
-        Me.tcEntityBills.Text = "Bills"
-        Me.tcEntityBills.UseVisualStyleBackColor = True
+        Me.tpEntityBills.Controls.Add(Me.gbBills)
+        Me.tpEntityBills.Location = New System.Drawing.Point(4, 24)
+        Me.tpEntityBills.Name = "tpEntityBills"
+        Me.tpEntityBills.Padding = New System.Windows.Forms.Padding(3)
+        Me.tpEntityBills.Size = New System.Drawing.Size(602, 297)
+        Me.tpEntityBills.TabIndex = 1
+        Me.tpEntityBills.Text = "Bills"
+        Me.tpEntityBills.UseVisualStyleBackColor = True
         '
         'gbBills
         '
@@ -997,15 +997,15 @@ Partial Class AppSettingsTree
         Me.dtBillLastProcessed.Size = New System.Drawing.Size(165, 23)
         Me.dtBillLastProcessed.TabIndex = 240
         '
-        'tcEntityCashDrop
+        'tpEntityCashDrop
         '
-        Me.tcEntityCashDrop.Controls.Add(Me.gbCashDrop)
-        Me.tcEntityCashDrop.Location = New System.Drawing.Point(4, 22)
-        Me.tcEntityCashDrop.Name = "tcEntityCashDrop"
-        Me.tcEntityCashDrop.Size = New System.Drawing.Size(602, 299)
-        Me.tcEntityCashDrop.TabIndex = 2
-        Me.tcEntityCashDrop.Text = "Cash Drop"
-        Me.tcEntityCashDrop.UseVisualStyleBackColor = True
+        Me.tpEntityCashDrop.Controls.Add(Me.gbCashDrop)
+        Me.tpEntityCashDrop.Location = New System.Drawing.Point(4, 22)
+        Me.tpEntityCashDrop.Name = "tpEntityCashDrop"
+        Me.tpEntityCashDrop.Size = New System.Drawing.Size(602, 299)
+        Me.tpEntityCashDrop.TabIndex = 2
+        Me.tpEntityCashDrop.Text = "Cash Drop"
+        Me.tpEntityCashDrop.UseVisualStyleBackColor = True
         '
         'gbCashDrop
         '
@@ -1087,15 +1087,15 @@ Partial Class AppSettingsTree
         Me.dtDropLastProcessed.Size = New System.Drawing.Size(165, 23)
         Me.dtDropLastProcessed.TabIndex = 320
         '
-        'tcEntityInvAdjust
+        'tpEntityInvAdjust
         '
-        Me.tcEntityInvAdjust.Controls.Add(Me.gbInvAdjust)
-        Me.tcEntityInvAdjust.Location = New System.Drawing.Point(4, 22)
-        Me.tcEntityInvAdjust.Name = "tcEntityInvAdjust"
-        Me.tcEntityInvAdjust.Size = New System.Drawing.Size(602, 299)
-        Me.tcEntityInvAdjust.TabIndex = 3
-        Me.tcEntityInvAdjust.Text = "Inv Adjust"
-        Me.tcEntityInvAdjust.UseVisualStyleBackColor = True
+        Me.tpEntityInvAdjust.Controls.Add(Me.gbInvAdjust)
+        Me.tpEntityInvAdjust.Location = New System.Drawing.Point(4, 22)
+        Me.tpEntityInvAdjust.Name = "tpEntityInvAdjust"
+        Me.tpEntityInvAdjust.Size = New System.Drawing.Size(602, 299)
+        Me.tpEntityInvAdjust.TabIndex = 3
+        Me.tpEntityInvAdjust.Text = "Inv Adjust"
+        Me.tpEntityInvAdjust.UseVisualStyleBackColor = True
         '
         'gbInvAdjust
         '
@@ -1738,17 +1738,17 @@ Partial Class AppSettingsTree
         Me.panEntity.ResumeLayout(False)
         Me.panEntity.PerformLayout()
         Me.tcEntity.ResumeLayout(False)
-        Me.tcEntitySalesReceipts.ResumeLayout(False)
+        Me.tpEntitySalesReceipts.ResumeLayout(False)
         Me.gbSalesReceipts.ResumeLayout(False)
         Me.gbSalesReceipts.PerformLayout()
-        Me.tcEntityBills.ResumeLayout(False)
+        Me.tpEntityBills.ResumeLayout(False)
         Me.gbBills.ResumeLayout(False)
         Me.gbBills.PerformLayout()
-        Me.tcEntityCashDrop.ResumeLayout(False)
+        Me.tpEntityCashDrop.ResumeLayout(False)
         Me.gbCashDrop.ResumeLayout(False)
         Me.gbCashDrop.PerformLayout()
         CType(Me.dgvDropXref, System.ComponentModel.ISupportInitialize).EndInit()
-        Me.tcEntityInvAdjust.ResumeLayout(False)
+        Me.tpEntityInvAdjust.ResumeLayout(False)
         Me.gbInvAdjust.ResumeLayout(False)
         Me.gbInvAdjust.PerformLayout()
         CType(Me.dgvInvAdjustXref, System.ComponentModel.ISupportInitialize).EndInit()

@@ -189,7 +189,7 @@ Partial Public Class AppSettingsTree
         qbSubtotalItemList = New List(Of QBSDKHelper.ItemSubtotal)
         qbSalesTaxItemList = New List(Of QBSDKHelper.ItemOtherCharge)
         qbTotalSalesOffsetItemList = New List(Of QBSDKHelper.ItemOtherCharge)
-        qbdAdjItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbAdjItemList = New List(Of QBSDKHelper.ItemOtherCharge)
         qbTipsItemList = New List(Of QBSDKHelper.ItemOtherCharge)
         qbDeliveryDiscountItemList = New List(Of QBSDKHelper.ItemOtherCharge)
         qbDiscountItemList = New List(Of QBSDKHelper.ItemDiscount)

@@ -99,7 +99,7 @@ Partial Public Class AppSettingsTree
         qbCreditItemList = qbItemOtherChargeList
         qbAdjustmentItemList = qbItemOtherChargeList
         qbTotalSalesOffsetItemList = qbItemOtherChargeList
-        qbdAdjItemList = qbItemOtherChargeList
+        qbAdjItemList = qbItemOtherChargeList
         qbTipsItemList = qbItemOtherChargeList
         qbDeliveryDiscountItemList = qbItemOtherChargeList
         qbReturnItemList = qbItemOtherChargeList
@@ -125,7 +125,7 @@ Partial Public Class AppSettingsTree
         BindQBCombo(cmbCreditItem, qbCreditItemList)
         BindQBCombo(cmbAdjustmentItem, qbAdjustmentItemList)
         BindQBCombo(cmbTotalSalesOffsetItem, qbTotalSalesOffsetItemList)
-        BindQBCombo(cmbAdjItem, qbdAdjItemList)
+        BindQBCombo(cmbAdjItem, qbAdjItemList)
         BindQBCombo(cmbTipsItem, qbTipsItemList)
         BindQBCombo(cmbDeliveryDiscountItem, qbDeliveryDiscountItemList)
         BindQBCombo(cmbReturnItem, qbReturnItemList)

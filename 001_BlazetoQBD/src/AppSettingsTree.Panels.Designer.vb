@@ -40,12 +40,12 @@ Partial Class AppSettingsTree
     Friend WithEvents lblDropXref As Label
     Friend WithEvents dgvDropXref As DataGridView
     Friend WithEvents tcEntity As TabControl
-    Friend WithEvents tcEntitySalesReceipts As TabPage
-    Friend WithEvents tcEntityBills As TabPage
-    Friend WithEvents tcEntityCashDrop As TabPage
+    Friend WithEvents tpEntitySalesReceipts As TabPage
+    Friend WithEvents tpEntityBills As TabPage
+    Friend WithEvents tpEntityCashDrop As TabPage
     Friend WithEvents cmbDropClearingAccount As ComboBox
     Friend WithEvents lblDropClearingAccount As Label
-    Friend WithEvents tcEntityInvAdjust As TabPage
+    Friend WithEvents tpEntityInvAdjust As TabPage
     Friend WithEvents gbInvAdjust As GroupBox
     Friend WithEvents cmbInvAdjustCOGSAccount As ComboBox
     Friend WithEvents lblInvAdjustCOGSAccount As Label

@@ -121,7 +121,7 @@ Partial Public Class AppSettingsTree
     Friend qbInvAdjustInvAssetAccountList As List(Of Account)
     Friend qbInvAdjustCOGSAccountList As List(Of Account)
 
-    Private qbdAdjItemList As List(Of ItemOtherCharge)
+    Private qbAdjItemList As List(Of ItemOtherCharge)
     Private qbTipsItemList As List(Of ItemOtherCharge)
     Private qbDeliveryDiscountItemList As List(Of ItemOtherCharge)
 
